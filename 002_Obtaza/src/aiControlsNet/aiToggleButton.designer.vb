@@ -1,0 +1,38 @@
+Namespace aiControlsNet
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class aiToggleButton
+  Inherits aiControlButton
+
+  'Control overrides dispose to clean up the component list.
+  <System.Diagnostics.DebuggerNonUserCode()> _
+  Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+    Try
+      If disposing AndAlso components IsNot Nothing Then
+        components.Dispose()
+      End If
+    Finally
+      MyBase.Dispose(disposing)
+    End Try
+  End Sub
+
+  'Required by the Control Designer
+  Private components As System.ComponentModel.IContainer
+
+  ' NOTE: The following procedure is required by the Control Designer
+  ' It can be modified using the Control Designer.  
+  ' Do not modify it using the code editor.
+  <System.Diagnostics.DebuggerStepThrough()> _
+  Private Sub InitializeComponent()
+    '
+    ' aiToggleButton
+    '
+    Me.SuspendLayout()
+    Me.AutoScaleDimensions = New System.Drawing.SizeF(6F, 13F)
+    Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+    Me.Name = "aiToggleButton"
+    Me.Size = New System.Drawing.Size(30, 26)
+    Me.ResumeLayout(False)
+
+  End Sub
+End Class
+End Namespace
