@@ -2,7 +2,7 @@ Namespace aiControlsNet
 ''' <summary>
 ''' Base for arrow styles. The Friend constructor keeps subclasses inside this assembly.
 ''' </summary>
-Public MustInherit Class Arrow
+Public MustInherit Class ArrowStyle
     Inherits GraphicalEllement
 
     Public Enum Style
@@ -10,25 +10,25 @@ Public MustInherit Class Arrow
     End Enum
 
     ''' <summary>
-    ''' Built once by reflection: one instance of every Arrow subclass in this assembly. Each
+    ''' Built once by reflection: one instance of every ArrowStyle subclass in this assembly. Each
     ''' subclass needs a constructor with no arguments.
     ''' </summary>
-    Public Shared ReadOnly AvailableStyles As ObjectModel.ReadOnlyCollection(Of Arrow) = New Collections.ObjectModel.ReadOnlyCollection(Of Arrow)(GetAvailableArrows)
+    Public Shared ReadOnly AvailableStyles As ObjectModel.ReadOnlyCollection(Of ArrowStyle) = New Collections.ObjectModel.ReadOnlyCollection(Of ArrowStyle)(GetAvailableArrows)
 
     Friend Sub New()
     End Sub
 
-    Public Shared Function GetDefaultStyle() As Arrow
+    Public Shared Function GetDefaultStyle() As ArrowStyle
         Return New ScrollButtonArrowStyle
     End Function
 
-    Private Shared Function GetAvailableArrows() As Generic.List(Of Arrow)
-        Dim T As Type = GetType(Arrow)
-        Dim L As New Generic.List(Of Arrow)
+    Private Shared Function GetAvailableArrows() As Generic.List(Of ArrowStyle)
+        Dim T As Type = GetType(ArrowStyle)
+        Dim L As New Generic.List(Of ArrowStyle)
         Dim Types As Type() = System.Reflection.Assembly.GetExecutingAssembly.GetTypes
         For Each cT As Type In Types
             If cT.IsSubclassOf(T) Then
-                L.Add(DirectCast(Activator.CreateInstance(cT, True), Arrow))
+                L.Add(DirectCast(Activator.CreateInstance(cT, True), ArrowStyle))
             End If
         Next
         Return L
@@ -38,8 +38,8 @@ Public MustInherit Class Arrow
     ''' Returns the shared instance from AvailableStyles. An unmatched style gets a new default
     ''' instance.
     ''' </summary>
-    Public Shared Function GetArrowStyle(ByVal ByStyle As Arrow.Style) As Arrow
-        For Each A As Arrow In AvailableStyles
+    Public Shared Function GetArrowStyle(ByVal ByStyle As ArrowStyle.Style) As ArrowStyle
+        For Each A As ArrowStyle In AvailableStyles
             If A.ArrowStyle = ByStyle Then Return A
         Next
         Return GetDefaultStyle()

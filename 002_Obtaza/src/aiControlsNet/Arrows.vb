@@ -19,7 +19,7 @@ Public Class Arrows
         Using p As New Pen(Colour)
 
             ' Only the four standard directions have a case. Any other result draws nothing.
-            Select Case Direction(Obtaza.aiControlsNet.Direction.StandardDirections.Up, Obtaza.aiControlsNet.Direction.StandardDirections.Down, Obtaza.aiControlsNet.Direction.StandardDirections.Left, Obtaza.aiControlsNet.Direction.StandardDirections.Right)
+            Select Case Direction({Obtaza.aiControlsNet.Direction.StandardDirections.Up, Obtaza.aiControlsNet.Direction.StandardDirections.Down, Obtaza.aiControlsNet.Direction.StandardDirections.Left, Obtaza.aiControlsNet.Direction.StandardDirections.Right})
 
                 ' The arms run up from the tip, so a Down arrow opens upward.
                 Case Obtaza.aiControlsNet.Direction.StandardDirections.Down
@@ -82,7 +82,7 @@ Public Class Arrows
 
         Using p As New Pen(Colour)
 
-            Select Case Direction(Obtaza.aiControlsNet.Direction.StandardDirections.Up, Obtaza.aiControlsNet.Direction.StandardDirections.Down, Obtaza.aiControlsNet.Direction.StandardDirections.Left, Obtaza.aiControlsNet.Direction.StandardDirections.Right)
+            Select Case Direction({Obtaza.aiControlsNet.Direction.StandardDirections.Up, Obtaza.aiControlsNet.Direction.StandardDirections.Down, Obtaza.aiControlsNet.Direction.StandardDirections.Left, Obtaza.aiControlsNet.Direction.StandardDirections.Right})
 
                 Case Obtaza.aiControlsNet.Direction.StandardDirections.Down
                     For t As Integer = 0 To Thickness - 1

@@ -90,7 +90,7 @@ Namespace aiControlsNet
             End If
 
             With Colours
-                Return PaintExpander(Location, Attributes.Size, Expanded, Attributes.Filled, .Item("ExpanderBorder", State, Color.Black), .Item("Expander", State, Color.Gray), g)
+                Return PaintExpander(Location, Attributes.Size, Expanded, Attributes.Filled, .Colour("ExpanderBorder", State, Color.Black), .Colour("Expander", State, Color.Gray), g)
             End With
 
         End Function

@@ -1,6 +1,6 @@
 Namespace aiControlsNet
 Public Class ScrollButtonArrowStyle
-    Inherits Arrow
+    Inherits ArrowStyle
 
     Public Overrides ReadOnly Property ArrowStyle() As Style
         Get

@@ -52,7 +52,7 @@ Public Class aiControlButtonColourScheme
 
 #Region " Properties "
 
-    Default Public Property [Arrow](Optional ByVal State As DisplayState = DisplayState.Normal) As DisplayColour
+    Default Public Property [Arrow](ByVal State As DisplayState) As DisplayColour
         Get
             Return _Arrow(State)
         End Get

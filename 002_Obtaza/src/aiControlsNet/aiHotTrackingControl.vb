@@ -170,7 +170,7 @@ Optional ByVal TransparentParameter As Object = Nothing)
     ' Empty or inverted bounds are dropped silently, e.g. Left 10 and Right 10.
     If Left >= Right Then Exit Sub
     If Top >= Bottom Then Exit Sub
-    _HotSpots.Add(New HotSpot(Left, Right, Top, Bottom, AssociatedWith, Action, _
+    _HotSpots.Add(New HotSpot(Rectangle.FromLTRB(Left, Top, Right, Bottom), AssociatedWith, Action, _
                  Selectable, TransparentParameter))
   End Sub
 

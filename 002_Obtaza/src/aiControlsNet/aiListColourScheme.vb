@@ -54,7 +54,7 @@ Public Class aiListColourScheme
     ''' <summary>
     ''' The Friend setter makes TreeLines read-only outside this assembly.
     ''' </summary>
-    Default Property [TreeLines](Optional ByVal State As DisplayState = DisplayState.Normal) As DisplayColour
+    Default Property [TreeLines](ByVal State As DisplayState) As DisplayColour
         Get
             Return _TreeLines(State)
         End Get
@@ -64,7 +64,7 @@ Public Class aiListColourScheme
         End Set
     End Property
 
-    Property [Expander](Optional ByVal State As DisplayState = DisplayState.Normal) As DisplayColour
+    Property [Expander](ByVal State As DisplayState) As DisplayColour
         Get
             Return _Expander(State)
         End Get
@@ -73,7 +73,7 @@ Public Class aiListColourScheme
             Change()
         End Set
     End Property
-    Property [ExpanderBorder](Optional ByVal State As DisplayState = DisplayState.Normal) As DisplayColour
+    Property [ExpanderBorder](ByVal State As DisplayState) As DisplayColour
         Get
             Return _ExpanderBorder(State)
         End Get
@@ -82,7 +82,7 @@ Public Class aiListColourScheme
             Change()
         End Set
     End Property
-    Property [CheckMark](Optional ByVal State As DisplayState = DisplayState.Normal) As DisplayColour
+    Property [CheckMark](ByVal State As DisplayState) As DisplayColour
         Get
             Return _CheckMark(State)
         End Get
@@ -91,7 +91,7 @@ Public Class aiListColourScheme
             Change()
         End Set
     End Property
-    Property [CheckMarkBackground](Optional ByVal State As DisplayState = DisplayState.Normal) As DisplayColour
+    Property [CheckMarkBackground](ByVal State As DisplayState) As DisplayColour
         Get
             Return _CheckMarkBackground(State)
         End Get

@@ -87,7 +87,7 @@ Public Class aiReportList
                 If Index Mod 2 Then
                     _Info.Colour_Foreground = _ColourScheme.BackgroundOdd(_Info.State)
                 Else
-                    _Info.Colour_Foreground = _ColourScheme.Item(_Info.State)
+                    _Info.Colour_Foreground = _ColourScheme.BackgroundEven(_Info.State)
                 End If
         End Select
 

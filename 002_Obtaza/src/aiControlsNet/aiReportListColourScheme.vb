@@ -24,7 +24,7 @@ Public Class aiReportListColourScheme
 
     Private _BackgroundEven() As DisplayColour = New DisplayColour(aiControlsNet.ColourScheme.RequiredStateColours) {}
 
-    Default Property [BackgroundEven](Optional ByVal State As DisplayState = DisplayState.Normal) As DisplayColour
+    Default Property [BackgroundEven](ByVal State As DisplayState) As DisplayColour
         Get
             Return _BackgroundEven(State)
         End Get
@@ -36,7 +36,7 @@ Public Class aiReportListColourScheme
     Private _BackgroundOdd() As DisplayColour = New DisplayColour(aiControlsNet.ColourScheme.RequiredStateColours) {}
 
 
-    Property [BackgroundOdd](Optional ByVal State As DisplayState = DisplayState.Normal) As DisplayColour
+    Property [BackgroundOdd](ByVal State As DisplayState) As DisplayColour
         Get
             Return _BackgroundOdd(State)
         End Get

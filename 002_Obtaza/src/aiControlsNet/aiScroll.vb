@@ -48,10 +48,36 @@ Partial Public Class aiScroll
   ''' </summary>
   ''' <remarks></remarks>
   ''' -----------------------------------------------------------------------------
-  Public ReadOnly Property HasControlButtons() As Boolean
+  Public Property HasControlButtons() As Boolean
     Get
       Return (_UpButton IsNot Nothing) Or (_DownButton IsNot Nothing)
     End Get
+    Set(ByVal value As Boolean)
+      If value = HasControlButtons Then Exit Property
+      If value Then
+        _UpButton = New aiControlButton
+        _DownButton = New aiControlButton
+        AddHandler _UpButton.ButtonDown, AddressOf _UpRepeater.Begin
+        AddHandler _UpButton.ButtonUp, AddressOf _UpRepeater.Complete
+        AddHandler _DownButton.ButtonDown, AddressOf _DownRepeater.Begin
+        AddHandler _DownButton.ButtonUp, AddressOf _DownRepeater.Complete
+        Controls.Add(_UpButton)
+        Controls.Add(_DownButton)
+        UpdateButtonOrientations()
+      Else
+        RemoveHandler _UpButton.ButtonDown, AddressOf _UpRepeater.Begin
+        RemoveHandler _UpButton.ButtonUp, AddressOf _UpRepeater.Complete
+        RemoveHandler _DownButton.ButtonDown, AddressOf _DownRepeater.Begin
+        RemoveHandler _DownButton.ButtonUp, AddressOf _DownRepeater.Complete
+        Controls.Remove(_UpButton)
+        Controls.Remove(_DownButton)
+        _UpButton.Dispose()
+        _DownButton.Dispose()
+        _UpButton = Nothing
+        _DownButton = Nothing
+      End If
+      ResizeMe(Me, EventArgs.Empty)
+    End Set
   End Property
 
   ''' -----------------------------------------------------------------------------
@@ -125,16 +151,16 @@ Partial Public Class aiScroll
   Private Sub UpdateButtonOrientations()
     If _UpButton IsNot Nothing Then
       If _Vertical Then
-        _UpButton.Arrow.Orientation = Obtaza.Direction.Up
+        _UpButton.Arrow.Orientation = Direction.Up
       Else
-        _UpButton.Arrow.Orientation = Obtaza.Direction.Left
+        _UpButton.Arrow.Orientation = Direction.Left
       End If
     End If
     If _DownButton IsNot Nothing Then
       If _Vertical Then
-        _DownButton.Arrow.Orientation = Obtaza.Direction.Down
+        _DownButton.Arrow.Orientation = Direction.Down
       Else
-        _DownButton.Arrow.Orientation = Obtaza.Direction.Right
+        _DownButton.Arrow.Orientation = Direction.Right
       End If
     End If
   End Sub

@@ -42,7 +42,7 @@ Public Class aiScrollColourScheme
     ''' <summary>
     ''' Track and TrackBorder can only be set within this assembly.
     ''' </summary>
-    Default Public Property [Track](Optional ByVal State As DisplayState = DisplayState.Normal) As DisplayColour
+    Default Public Property [Track](ByVal State As DisplayState) As DisplayColour
         Get
             Return _Track(State)
         End Get
@@ -51,7 +51,7 @@ Public Class aiScrollColourScheme
             Change()
         End Set
     End Property
-    Public Property [TrackBorder](Optional ByVal State As DisplayState = DisplayState.Normal) As DisplayColour
+    Public Property [TrackBorder](ByVal State As DisplayState) As DisplayColour
         Get
             Return _TrackBorder(State)
         End Get

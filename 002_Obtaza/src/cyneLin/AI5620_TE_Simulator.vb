@@ -299,10 +299,10 @@ Namespace cyneLin
             Try
               ' A missing parameter reads as -1. If building the quantity or the impedance from it
               ' throws, the catch below logs a minor error and substitutes the standard impedance.
-              Dim C = Capacitance.InFarads(UnitData.ItemValue(ParameterID.ComplexImpedance1_Capacitance, -1.0))
-              Dim R1 = Resistance.InOhms(UnitData.ItemValue(ParameterID.ComplexImpedance1_Resistance1, -1.0))
-              Dim R2 = Resistance.InOhms(UnitData.ItemValue(ParameterID.ComplexImpedance1_Resistance2, -1.0))
-              Dim N = UnitData.ItemValue(ParameterID.ComplexImpedance1_Name, "TBR-21")
+              Dim C = Capacitance.InFarads(UnitData.ItemValue(UPDIndex.Complex_Impedance1_C1, -1.0))
+              Dim R1 = Resistance.InOhms(UnitData.ItemValue(UPDIndex.Complex_Impedance1_R1, -1.0))
+              Dim R2 = Resistance.InOhms(UnitData.ItemValue(UPDIndex.Complex_Impedance1_R2, -1.0))
+              Dim N = UnitData.ItemValue(UPDIndex.Complex_Impedance1_Name, "TBR-21")
               If N Is Nothing OrElse N.Length <= 0 Then N = "Unknown complex impedance"
               ' R2 is passed before R1. Keep this argument order when editing.
               Dim ComPed = New ComplexImpedance(N, R2, R1, C)
@@ -325,10 +325,10 @@ Namespace cyneLin
             End Try
 
             Try
-              Dim C = Capacitance.InFarads(UnitData.ItemValue(ParameterID.ComplexImpedance2_Capacitance, -1.0))
-              Dim R1 = Resistance.InOhms(UnitData.ItemValue(ParameterID.ComplexImpedance2_Resistance1, -1.0))
-              Dim R2 = Resistance.InOhms(UnitData.ItemValue(ParameterID.ComplexImpedance2_Resistance2, -1.0))
-              Dim N = UnitData.ItemValue(ParameterID.ComplexImpedance2_Name, "German-ZR")
+              Dim C = Capacitance.InFarads(UnitData.ItemValue(UPDIndex.Complex_Impedance2_C1, -1.0))
+              Dim R1 = Resistance.InOhms(UnitData.ItemValue(UPDIndex.Complex_Impedance2_R1, -1.0))
+              Dim R2 = Resistance.InOhms(UnitData.ItemValue(UPDIndex.Complex_Impedance2_R2, -1.0))
+              Dim N = UnitData.ItemValue(UPDIndex.Complex_Impedance2_Name, "German-ZR")
               If N Is Nothing OrElse N.Length <= 0 Then N = "Unknown complex impedance"
               Dim ComPed = New ComplexImpedance(N, R2, R1, C)
               If ComPed = Impedance.German_ZR Then
@@ -346,14 +346,14 @@ Namespace cyneLin
             ' A file without a version item counts as version 2.0 and gets only two complex
             ' impedances. Impedance 3 is last in the list, so if it fails to read it is just left
             ' out and no other index moves.
-            If UnitData.ItemValue(ParameterID.UnitParameterDataVersion, 2.0) >= 3.0 Then
+            If UnitData.ItemValue(UPDIndex.Unit_Parameter_Data_Version, 2.0) >= 3.0 Then
               'Support Complex Impedance 3
 
               Try
-                Dim C = Capacitance.InFarads(UnitData.ItemValue(ParameterID.ComplexImpedance3_Capacitance, -1.0))
-                Dim R1 = Resistance.InOhms(UnitData.ItemValue(ParameterID.ComplexImpedance3_Resistance1, -1.0))
-                Dim R2 = Resistance.InOhms(UnitData.ItemValue(ParameterID.ComplexImpedance3_Resistance2, -1.0))
-                Dim N = UnitData.ItemValue(ParameterID.ComplexImpedance3_Name, "Optional Impedance")
+                Dim C = Capacitance.InFarads(UnitData.ItemValue(UPDIndex.Complex_Impedance3_C1, -1.0))
+                Dim R1 = Resistance.InOhms(UnitData.ItemValue(UPDIndex.Complex_Impedance3_R1, -1.0))
+                Dim R2 = Resistance.InOhms(UnitData.ItemValue(UPDIndex.Complex_Impedance3_R2, -1.0))
+                Dim N = UnitData.ItemValue(UPDIndex.Complex_Impedance3_Name, "Optional Impedance")
                 If N Is Nothing OrElse N.Length <= 0 Then N = "Unknown complex impedance"
                 Dim ComPed = New ComplexImpedance(N, R2, R1, C)
                 ImpList.Add(ComPed)
@@ -2235,8 +2235,8 @@ Namespace cyneLin
 
         _Notifier = New MainProcess(Me, Proc)
 
-        _Pattern = New PatternGeneratorProcess(Me, _App.Scripting.Item(2))
-        _FSKDecoder = New FSKDecoderProcess(Me, _App.Scripting.Item(3))
+        _Pattern = New PatternGeneratorProcess(Me, _App.Scripting(2))
+        _FSKDecoder = New FSKDecoderProcess(Me, _App.Scripting(3))
       End Sub
 
       Friend Overrides Sub Shutdown()

@@ -420,7 +420,7 @@ Namespace cyneLin
             Support.StartMFGenerator(RollCount, TimerValue)
         End Sub
 
-        Public Sub LoadSymbol(ByVal SymbolIndex As Integer, ByVal Symbol As MultiToneSignal, ByVal OnTime As TimeInterval, Optional ByVal OffTime As TimeInterval = Nothing)
+        Public Sub LoadSymbol(ByVal SymbolIndex As Integer, ByVal Symbol As MultiToneSignal, ByVal OnTime As TimeInterval, Optional ByVal OffTime As TimeInterval = Nothing) Implements IMFGeneratorCapableApplication.LoadSymbol
             ' Only one or two tones are accepted, and both limits are checked before anything is
             ' written.
             If Symbol.Tones.Count > 2 Then
@@ -2790,7 +2790,7 @@ Unsupported:
             Public Overrides Sub StopRecording()
                 _State = RecordingState.Stopped
             End Sub
-            Protected Sub StartRecording(ByVal SampleRate As Frequency, ByVal SampleCount As Integer, ByVal BufferBottom As Integer, ByVal Indefinite As Boolean)
+            Protected Overloads Sub StartRecording(ByVal SampleRate As Frequency, ByVal SampleCount As Integer, ByVal BufferBottom As Integer, ByVal Indefinite As Boolean)
                 Dim bFound As Boolean = False
                 For Each f In SupportedSampleRates
                     ' A rate within 1 Hz of a supported rate is accepted.
@@ -2821,7 +2821,7 @@ Unsupported:
             Private _DownloadIndex As Integer = 0
             Private _DownloadCount As Integer = 0
             Private _ReservationTicket As IReservationTicket = Nothing
-            Friend Sub StartDownload(ByVal Stream As SampleWriter, ByVal Source As SupportScriptManager.DownloadSources, ByVal Blocksize As Integer, ByVal Interval As Double, ByVal CallWhenComplete As DownloadCompleteDelegate)
+            Friend Overloads Sub StartDownload(ByVal Stream As SampleWriter, ByVal Source As SupportScriptManager.DownloadSources, ByVal Blocksize As Integer, ByVal Interval As Double, ByVal CallWhenComplete As DownloadCompleteDelegate)
                 ' The resource is reserved before anything else. The ticket is revoked in
                 ' ReceivedDownloadSamples when a packet flagged as last arrives.
                 _ReservationTicket = _App.Support.DownloadResource.Reserve(Me)

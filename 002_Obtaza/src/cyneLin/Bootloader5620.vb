@@ -31,7 +31,7 @@ Namespace cyneLin
 
 #End Region
 
-    Public Overrides ReadOnly Property DeviceModel() As BaseClasses.aiModel
+    Public Overrides ReadOnly Property DeviceModel() As aiModel
         Get
             Return Model
         End Get

@@ -43,7 +43,7 @@ Friend Class Bootloader7280
             Throw New NotSupportedException("AI-7280 bootloader can only be intercepted on COM")
         End If
 
-        Return cyneLin.BaseClasses.HALBootloader.Intercept(Medium, TimeoutMs, 150)
+        Return HALBootloader.Intercept(Medium, TimeoutMs, 150)
     End Function
     ''' <summary>
     ''' Failure receives the text from _RamTest and stays an empty string when the caller omits it.

@@ -22,7 +22,7 @@ Namespace cyneLin
         Private WithEvents _Items As New FIFO(Of Object)(500, FIFO(Of Object).OverflowBehaviour.DropOldest)
         Private _Frozen As Boolean = False
 
-        Friend Event Changed As aiLibrary.IChangable.ChangedEventHandler
+        Friend Event Changed As aiLibrary.IChangable.ChangedEventHandler Implements aiLibrary.IChangable.Changed
 
         Public Property IsFrozen() As Boolean
             Get

@@ -13,7 +13,7 @@ Public Class DTMFDetector
         _App = LinkedTo
     End Sub
 
-    Friend Sub QueueStatusCommands()
+    Friend Sub QueueStatusCommands() Implements IAppSupportObject.QueueStatusCommands
         'Nothing to do here since our only DTMF properties come from notifications
     End Sub
 
@@ -21,7 +21,7 @@ Public Class DTMFDetector
     ''' Restores the level threshold as well as enable and tolerance. Synchronize reapplies only the
     ''' last two and leaves the threshold as it is.
     ''' </summary>
-    Public Sub ResetToDefaults()
+    Public Sub ResetToDefaults() Implements IAppSupportObject.ResetToDefaults
         Me.LevelThreshold = SignalLevel.IndBV(-40)
         With _App
             .HopSet("DTMF.Enable") = 1
@@ -30,7 +30,7 @@ Public Class DTMFDetector
         End With
     End Sub
 
-    Friend Sub Synchronize()
+    Friend Sub Synchronize() Implements IAppSupportObject.Synchronize
         With _App
             .HopSet("DTMF.Enable") = 1
             .HopSet("DTMF.FreqTol") = DefaultFrequencyTollerance

@@ -29,7 +29,7 @@ Namespace cyneLin
     ''' Restores the same values as the field initializers. _PulseTimeout has no setter and is not
     ''' touched; it stays 2 s.
     ''' </summary>
-    Public Overridable Sub ResetToDefaults()
+    Public Overridable Sub ResetToDefaults() Implements IAppSupportObject.ResetToDefaults
       _BreakIntervalMinimum = TimeInterval.InMilliseconds(55)
       _BreakIntervalMaximum = TimeInterval.InMilliseconds(75)
       _MakeIntervalMinimum = TimeInterval.InMilliseconds(30)
@@ -537,7 +537,7 @@ Namespace cyneLin
     ''' -35 dBV is about 17.8 mV rms (10^(-35/20) V). Slots 0 and 1 get 12 kHz and 16 kHz and the
     ''' rest are cleared. Both frequencies go through the capability range checks in the setter.
     ''' </summary>
-    Public Sub ResetToDefaults()
+    Public Sub ResetToDefaults() Implements IAppSupportObject.ResetToDefaults
       LevelThreshold = SignalLevel.IndBV(-35)
       For i As Integer = 0 To TemplateCount - 1
         Select Case i
@@ -703,11 +703,21 @@ Namespace cyneLin
     Private Function _Reserve(ByVal OnBehalfOf As Object) As IReservationTicket Implements IReservableResource.Reserve
       Return Reserve(OnBehalfOf)
     End Function
-    Private ReadOnly Property ResourceName() As String Implements IReservableResource.ResourceName
+    Private ReadOnly Property ResourceName() As String
       Get
         Return (_Resource.ResourceName)
       End Get
     End Property
+    Private Sub CheckReservation(ByVal Requestor As Object)
+      ' As ToneGenerator: a reserved modulator accepts calls only from its holder, an unreserved
+      ' one only from itself.
+      If Requestor Is Nothing Then Throw New System.NullReferenceException
+      If IsReserved Then
+        If Not _Resource.IsReservedBy(Requestor) Then Throw New ResourceConflictException(Requestor.ToString & " cannot modify " & ResourceName & " because it is reserved by " & _Resource.ReservedBy)
+      ElseIf Not Requestor Is Me Then
+        Throw New ResourceConflictException(ResourceName & " cannot be manipulated by " & Requestor.ToString)
+      End If
+    End Sub
     Friend Function TryReserve(ByVal OnBehalfOf As Object) As IReservationTicket
       Return _Resource.TryReserve(OnBehalfOf)
     End Function
@@ -778,7 +788,7 @@ Namespace cyneLin
     ''' Only releases the generator tickets and resets the state flag; no stop command is queued
     ''' here.
     ''' </summary>
-    Public Sub ResetToDefaults()
+    Public Sub ResetToDefaults() Implements IAppSupportObject.ResetToDefaults
       RevokeResourceReservations()
       _State = SignalGeneratorState.Inactive
     End Sub
@@ -826,7 +836,7 @@ Namespace cyneLin
       _App = LinkedTo
     End Sub
 
-    Public Sub ResetToDefaults()
+    Public Sub ResetToDefaults() Implements IAppSupportObject.ResetToDefaults
       'stop the echo generator
       StopGenerator()
       'remove all existing echos

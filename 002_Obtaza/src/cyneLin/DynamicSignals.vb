@@ -1392,6 +1392,14 @@ Namespace cyneLin
         Private Shared _lock As New Object
 
         ''' <summary>
+        ''' A named shape that the device reports but that is not loaded here: it has no samples
+        ''' and the ID 0.
+        ''' </summary>
+        Public Shared Function Create(ByVal Name As String) As CustomWaveShape
+            Return New CustomWaveShape(0, Name, -1, {})
+        End Function
+
+        ''' <summary>
         ''' The ID object used for tracking a custom waveform object by scripting processors.
         ''' </summary>
         Friend ReadOnly ID As Integer = Nothing

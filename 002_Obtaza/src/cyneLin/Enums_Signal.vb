@@ -75,6 +75,12 @@ Public Enum ProtectiveAction
     ''' <remarks></remarks>
     Ringing_Loads_Disconnected = &H4
 
+    ''' <summary>
+    ''' Fixed and AC Terminations Disconnected
+    ''' </summary>
+    ''' <remarks></remarks>
+    Fixed_And_AC_Terminations_Disconnected = &H8
+
 End Enum
 
 ''' <summary>

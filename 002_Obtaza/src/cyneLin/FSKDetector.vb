@@ -11,10 +11,10 @@ Public Class FSKDetector
         _App = App
     End Sub
 
-    Friend Sub QueueStatusCommands()
+    Friend Sub QueueStatusCommands() Implements IAppSupportObject.QueueStatusCommands
     End Sub
 
-    Public Sub ResetToDefaults()
+    Public Sub ResetToDefaults() Implements IAppSupportObject.ResetToDefaults
         Me.LevelThreshold = SignalLevel.IndBV(-40)
         _App.HopSet("FSK.Enable") = 1
     End Sub
@@ -22,7 +22,7 @@ Public Class FSKDetector
     ''' <summary>
     ''' Unlike ResetToDefaults, this only re-enables the receiver and keeps the current threshold.
     ''' </summary>
-    Friend Sub Synchronize()
+    Friend Sub Synchronize() Implements IAppSupportObject.Synchronize
         With _App
             .HopSet("FSK.Enable") = 1
         End With

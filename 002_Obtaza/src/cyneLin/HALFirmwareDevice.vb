@@ -603,7 +603,7 @@ Namespace cyneLin
             Return Me.GetValue(HALReferenceType.HOP, Ref, DefaultValue, Queue, "?" & FullName)
         End Function
 
-        Protected Friend Function Queue_HopGet(ByVal PropertyName As String, ByVal DefaultValue As Double, Optional ByVal OnResponse As ResponseCallback = Nothing) As INumericResponse
+        Protected Friend Function Queue_HopGet(ByVal PropertyName As String, Optional ByVal DefaultValue As Double = 0.0, Optional ByVal OnResponse As ResponseCallback = Nothing) As INumericResponse
             Dim FullName As String = ""
             Dim Ref As Integer
 

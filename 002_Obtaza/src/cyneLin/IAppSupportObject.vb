@@ -6,6 +6,12 @@ Interface IAppSupportObject
 
     Sub Shutdown()
 
+    Sub Synchronize()
+
+    Sub ResetToDefaults()
+
+    Sub QueueStatusCommands()
+
 End Interface
 
 

@@ -44,6 +44,15 @@ Public MustInherit Class RecordingManager
         StopRecording()
     End Sub
 
+    Protected Overridable Sub Synchronize() Implements IAppSupportObject.Synchronize
+    End Sub
+
+    Protected Overridable Sub QueueStatusCommands() Implements IAppSupportObject.QueueStatusCommands
+    End Sub
+
+    Protected Overridable Sub ResetToDefaults() Implements IAppSupportObject.ResetToDefaults
+    End Sub
+
     ''' <summary>
     ''' Only registers the writer; samples arrive later through ReceivedDownloadSamples.
     ''' </summary>

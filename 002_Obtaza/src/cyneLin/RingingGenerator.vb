@@ -26,7 +26,7 @@ Namespace cyneLin
             End If
         End Sub
         '
-        Protected Overridable Sub Synchronize()
+        Protected Overridable Sub Synchronize() Implements IAppSupportObject.Synchronize
             With _App
                 _Capabilities = TryCast(_App.GetCapabilities(), IRingGeneratorCapabilities)
                 If _Capabilities Is Nothing Then
@@ -44,10 +44,10 @@ Namespace cyneLin
             End With
         End Sub
         '
-        Protected Overridable Sub QueueStatusCommands()
+        Protected Overridable Sub QueueStatusCommands() Implements IAppSupportObject.QueueStatusCommands
         End Sub
         '
-        Public Overridable Sub ResetToDefaults()
+        Public Overridable Sub ResetToDefaults() Implements IAppSupportObject.ResetToDefaults
             ' The generator is stopped before the defaults are written: 60 Vrms, 22 Hz, 48 V DC
             ' bias, sinusoidal. These defaults still go through the capability checks, so on a
             ' device whose limits exclude them this throws after ringing has already stopped.

@@ -38,6 +38,10 @@ Namespace cyneLin
             AM_Modulator = 2
             FSK_Generator = 4
             MF_Generator = 8
+            ''' <summary>
+            ''' The generator that would carry DTMF on a device whose DTMF comes from elsewhere.
+            ''' </summary>
+            DTMF_Gen_Unused = 16
         End Enum
         '
         Private _Name As String = ""
@@ -501,10 +505,10 @@ Namespace cyneLin
             End With
         End Sub
 
-        Friend Sub QueueStatusCommands()
+        Friend Sub QueueStatusCommands() Implements IAppSupportObject.QueueStatusCommands
         End Sub
         '
-        Friend Sub Synchronize()
+        Friend Sub Synchronize() Implements IAppSupportObject.Synchronize
             With _App
                 _Capabilities = TryCast(_App.GetCapabilities(), IToneGeneratorCapabilities)
                 If _Capabilities Is Nothing Then
@@ -533,7 +537,7 @@ Namespace cyneLin
         ''' <item>Signal strength of 0dBm0</item>
         ''' <item>Waveshape is sinusoidal</item></list>
         ''' </remarks>        
-        Public Sub ResetToDefaults()
+        Public Sub ResetToDefaults() Implements IAppSupportObject.ResetToDefaults
             ' Like the other public members, this does nothing while the tone is reserved.
             If IsReserved Then
                 Exit Sub

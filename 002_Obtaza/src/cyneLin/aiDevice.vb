@@ -39,8 +39,8 @@ Namespace cyneLin
             Get
                 Dim L As New List(Of CommunicationMediumDescriptor)
                 ' With no model given, the unfiltered list is returned.
-                If ForModel Is Nothing Then Return AvailableCommunicationMediums
-                For Each CMD As CommunicationMediumDescriptor In AvailableCommunicationMediums
+                If ForModel Is Nothing Then Return aiDevice.AvailableCommunicationMediums
+                For Each CMD As CommunicationMediumDescriptor In aiDevice.AvailableCommunicationMediums
                     ' Media that the model cannot use are dropped before any other check.
                     If Not ForModel.SupportedCommunicationMediums().Contains(CMD.MediumType) Then Continue For
                     Select Case CMD.MediumType

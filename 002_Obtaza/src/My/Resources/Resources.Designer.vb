@@ -45,5 +45,50 @@ Namespace My.Resources
                 resourceCulture = value
             End Set
         End Property
+        
+        '''<summary>
+        '''  Looks up a localized string holding the HOP table of the AI-5120 primary application (XML).
+        '''</summary>
+        Friend ReadOnly Property AI_5120() As String
+            Get
+                Return ResourceManager.GetString("AI_5120", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string holding the HOP table of the AI-5620 primary application (XML).
+        '''</summary>
+        Friend ReadOnly Property AI_5620() As String
+            Get
+                Return ResourceManager.GetString("AI_5620", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string holding the HOP table of the AI-7280 primary application (XML).
+        '''</summary>
+        Friend ReadOnly Property AI_7280() As String
+            Get
+                Return ResourceManager.GetString("AI_7280", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string holding the AI-5620 support script source.
+        '''</summary>
+        Friend ReadOnly Property ai5620SupportScript() As String
+            Get
+                Return ResourceManager.GetString("ai5620SupportScript", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string holding the AI-7280 support script source.
+        '''</summary>
+        Friend ReadOnly Property ai7280SupportScript() As String
+            Get
+                Return ResourceManager.GetString("ai7280SupportScript", resourceCulture)
+            End Get
+        End Property
     End Module
 End Namespace

@@ -9,6 +9,8 @@ Namespace aiLibrary.Collections
 
         Function IndexOf(ByVal Item As T) As Integer
 
+        ReadOnly Property Count() As Integer
+
     End Interface
 
     Public Interface AIList(Of T)

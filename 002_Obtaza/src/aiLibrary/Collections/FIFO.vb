@@ -11,7 +11,7 @@ Namespace aiLibrary.Collections
     ''' <typeparam name="T"></typeparam>
     ''' <remarks></remarks>
     Public Class FIFO(Of T)
-        Inherits AIEnumerable
+        Implements AIEnumerable
         Implements IChangable, IQueue
 
         ''' <summary>
@@ -257,7 +257,7 @@ Namespace aiLibrary.Collections
         End Function
 
 
-        Public Shadows Function GetEnumerator() As System.Collections.IEnumerator
+        Public Shadows Function GetEnumerator() As System.Collections.IEnumerator Implements IEnumerable.GetEnumerator
             Return L.GetEnumerator()
         End Function
     End Class

@@ -492,6 +492,8 @@ Namespace cyneLin.BaseClasses
         ''' the index it stands for.
         ''' </summary>
         Protected Enum UPDIndex
+            Unit_Parameter_Data_Version = 8
+
             Num_SDRAM_Columns = 20
             Num_SDRAM_Rows = 21
 
@@ -580,6 +582,14 @@ Namespace cyneLin.BaseClasses
             Inherits aiDeviceException
 
             Public ReadOnly ErrorCode As Integer
+
+            ''' <summary>
+            ''' The error bits that carry a sub-code, which FromErrorCode reads.
+            ''' </summary>
+            Public Enum ErrorInfo
+                Ext_Hop = 6
+                Arguments_Invalid = 7
+            End Enum
 
             Private Sub New(ByVal Code As Integer, ByVal Msg As String, _
                             Optional ByVal Severity As ExceptionSeverity = ExceptionSeverity.Critical)

@@ -51,7 +51,7 @@ Friend Class AI7280Model
         Return New CommunicationMediumType() {CommunicationMediumType.COM, CommunicationMediumType.USB}
     End Function
 
-    Public Overrides Function HardwareVersionToBootloaderIDCode(ByVal HWVersion As System.Version) As String
+    Public Overrides Function HardwareVersionToBootloaderIDCode(ByVal HWVersion As Version) As String
         If HWVersion Is Nothing Then Return ""
 
         ' Version.ToString prints only the parts that were set, so a version built as 1.0.0 gives

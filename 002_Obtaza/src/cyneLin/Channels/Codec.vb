@@ -22,6 +22,12 @@ Friend MustInherit Class Codec
     ''' <remarks>Returns number of bytes encoded.</remarks>
     Public MustOverride Function Encode(ByVal C As Communication) As Integer Implements ICodec.Encode
 
+    ''' <summary>
+    ''' The number of bytes the communication item takes when encoded; 0 for items this codec does
+    ''' not handle.
+    ''' </summary>
+    Default Public MustOverride ReadOnly Property EncodedLength(ByVal C As Communication) As Integer
+
     ' supplies the given number of bytes from the Index into a new array and returns it.
     Protected Function ByteArraySubSet(ByVal Data() As Byte, ByVal Index As Integer, ByVal Count As Integer) As Byte()
         ' A zero or negative Count returns an empty array before Index is checked.

@@ -4,7 +4,7 @@ Imports Obtaza.aiLibrary.Collections
 Namespace cyneLin.Channels
 ' Handles filtering traces.  filters by +-communication type etc
 Friend Class ComTraceFilter
-    Inherits AIEnumerable
+    Implements AIEnumerable
 
     '****
     '**** properties
@@ -88,7 +88,7 @@ Friend Class ComTraceFilter
 #End Region
 
 #Region "Change Notifications"
-    Public Event Changed As IChangable.ChangedEventHandler
+    Public Event Changed As IChangable.ChangedEventHandler Implements IChangable.Changed
     Private Sub Change(Optional ByVal Sender As Object = Nothing, Optional ByVal E As EventArgs = Nothing)
         RaiseEvent Changed(Me, EventArgs.Empty)
     End Sub
@@ -153,7 +153,7 @@ Friend Class ComTraceFilter
     ''' <summary>
     ''' Each call builds a fresh enumerator, so a changed setting applies at the next enumeration.
     ''' </summary>
-    Public Function GetEnumerator() As System.Collections.IEnumerator
+    Public Function GetEnumerator() As System.Collections.IEnumerator Implements IEnumerable.GetEnumerator
         Return New FilteredEnumerator(_Trace, Me)
     End Function
 

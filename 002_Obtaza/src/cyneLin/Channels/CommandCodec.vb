@@ -47,7 +47,7 @@ Friend Class CommandCodec ' defines channels as text commands that end with a ch
         Return b.Length
     End Function
 
-    Public Overridable ReadOnly Property EncodedLength(ByVal C As Communication) As Integer
+    Public Overrides ReadOnly Property EncodedLength(ByVal C As Communication) As Integer
         Get
             Dim Cmd As Command = TryCast(C, Command)
             If Cmd Is Nothing Then Return 0

@@ -21,6 +21,9 @@ Namespace cyneLin.Channels
     Friend Interface IScheduleable
         ReadOnly Property Priority() As Integer
         Function GetNext() As Communication
+        ReadOnly Property HasDataToSend() As Boolean
+        ReadOnly Property HasTimeDeadline() As Boolean
+        ReadOnly Property MillisecondsToDeadline() As Integer
     End Interface
 
 End Namespace

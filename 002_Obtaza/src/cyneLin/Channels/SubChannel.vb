@@ -57,7 +57,7 @@ Namespace cyneLin.Channels
             If P Is Nothing Then Return Nothing
             Return CType(P, Packet)
         End Function
-        Friend ReadOnly Property HasDataToSend As Boolean
+        Friend ReadOnly Property HasDataToSend As Boolean Implements IScheduleable.HasDataToSend
             Get
                 Return _TXQ.Length > 0
             End Get
@@ -65,12 +65,12 @@ Namespace cyneLin.Channels
         ''' <summary>
         ''' Always False, so the schedulers treat subchannels purely in round-robin order.
         ''' </summary>
-        Friend ReadOnly Property HasTimeDeadline As Boolean
+        Friend ReadOnly Property HasTimeDeadline As Boolean Implements IScheduleable.HasTimeDeadline
             Get
                 Return False
             End Get
         End Property
-        Friend ReadOnly Property MillisecondsToDeadline As Integer
+        Friend ReadOnly Property MillisecondsToDeadline As Integer Implements IScheduleable.MillisecondsToDeadline
             Get
                 Return 0
             End Get

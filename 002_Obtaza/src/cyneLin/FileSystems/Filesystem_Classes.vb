@@ -298,6 +298,8 @@ Namespace cyneLin.FileSystems
 
         Public MustOverride Function GetFile(ByVal Index As Integer) As File Implements IFilesystem.GetFile
 
+        Default Public MustOverride ReadOnly Property Item(ByVal ID As FileID) As File Implements IFilesystem.Item
+
         ' Additional items to implement in inheriting class
         Public MustOverride Sub FullyLoad(ByVal File As File) Implements IFilesystem.FullyLoad
 

@@ -226,7 +226,7 @@ Friend Class FlashFileSystem
         Return _FilesPublic(Index)
     End Function
 
-    Default Public Overloads ReadOnly Property FileByID(ByVal ID As FileID) As File
+    Default Public Overloads Overrides ReadOnly Property Item(ByVal ID As FileID) As File
         Get
             With _FilesPublic
                 Dim Index As Int32
@@ -240,15 +240,15 @@ Friend Class FlashFileSystem
         End Get
     End Property
 
-    Default Public Overloads ReadOnly Property FileByID(ByVal FileType As Byte, ByVal Number As Int32) As File
+    Default Public Overloads ReadOnly Property Item(ByVal FileType As Byte, ByVal Number As Int32) As File
         Get
-            Return FileByID(New FileID(FileType, Number))
+            Return Item(New FileID(FileType, Number))
         End Get
     End Property
 
-    Default Public Overloads ReadOnly Property FileByID(ByVal FileType As FileClassification, ByVal Number As Int32) As File
+    Default Public Overloads ReadOnly Property Item(ByVal FileType As FileClassification, ByVal Number As Int32) As File
         Get
-            Return FileByID(Convert.ToByte(FileType), Number)
+            Return Item(Convert.ToByte(FileType), Number)
         End Get
     End Property
 
@@ -362,7 +362,7 @@ Friend Class FlashFileSystem
         ' directory and all files.
         For SectorNum As Int32 = 1 To NumSectors - 1
             ' Sector 1 reports 100 * 1 / 7, about 14 percent, and sector 7 reports 100.
-            If Callback IsNot Nothing Then Callback(100 * SectorNum / (NumSectors - 1), "Formatting flash sector " & SectorNum)
+            If Callback IsNot Nothing Then Callback(100 * SectorNum / (NumSectors - 1), New String() {"Formatting flash sector " & SectorNum})
             _EraseSector(SectorNum, "Formatting sector " & SectorNum)
         Next
         _Directory.Clear()
@@ -435,7 +435,7 @@ Friend Class FlashFileSystem
             If IsCorrupt Then Throw New FileSystemException("Cannot perform flash update since corruption has been detected", , ExceptionSeverity.Critical)
             Dim TProgress As New TaskProgressMediator(Callback)
             TProgress.FirstTask(1, "Initializing filesystem access")
-            If Callback IsNot Nothing Then Callback(0, "Preparing filesystem update")
+            If Callback IsNot Nothing Then Callback(0, New String() {"Preparing filesystem update"})
             'Work on a copy of the directory
             Dim DirCopy As DirectoryTable = _Directory.Copy
             'Ok change list

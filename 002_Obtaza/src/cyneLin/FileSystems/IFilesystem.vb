@@ -21,6 +21,8 @@ Friend Interface IFilesystem
 
     Function GetFile(ByVal Index As Integer) As File
 
+    Default ReadOnly Property Item(ByVal ID As FileID) As File
+
     Sub FullyLoad(ByVal File As File)
 
     Sub Add(ByVal File As File)

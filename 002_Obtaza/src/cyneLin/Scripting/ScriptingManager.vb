@@ -236,7 +236,7 @@ Friend Class ScriptingManager : Implements IAppSupportObject
             If VariableNumber < 0 Or VariableNumber > _Capabilities.ScriptLocalSize Then Throw New ArgumentException("Illegal variable number " & VariableNumber)
             If Processor <= 0 Or Processor > _Capabilities.ScriptProcessorCount Then Throw New ArgumentException("Illegal processor number " & Processor)
             If TraceVariableName Is Nothing Then TraceVariableName = "Local # " & VariableNumber & " on " & Processor
-            _App.PutValue(HALFirmwareDevice.HALReferenceType.DataPool, CalcualteLocalVariableRef(Processor, VariableNumber), _
+            _App.SetValue(HALFirmwareDevice.HALReferenceType.DataPool, CalcualteLocalVariableRef(Processor, VariableNumber), _
                           Queue, True, TraceVariableName) = value
         End Set
     End Property
@@ -274,14 +274,14 @@ Friend Class ScriptingManager : Implements IAppSupportObject
             CheckCapabilities()
             If SharedVariableNumber < 0 Or SharedVariableNumber > _Capabilities.ScriptGlobalSize Then Throw New ArgumentException("Illegal variable number " & SharedVariableNumber)
             If TraceVariableName Is Nothing Then TraceVariableName = "Shared # " & SharedVariableNumber
-            _App.PutValue(HALFirmwareDevice.HALReferenceType.DataPool, CalcualteGlobalVariableRef(SharedVariableNumber), _
+            _App.SetValue(HALFirmwareDevice.HALReferenceType.DataPool, CalcualteGlobalVariableRef(SharedVariableNumber), _
                           Queue, True, TraceVariableName) = value
         End Set
     End Property
 #End Region
 
 #Region "User interface events"
-    Private Sub QueueStatusCommands()
+    Private Sub QueueStatusCommands() Implements IAppSupportObject.QueueStatusCommands
         For Each P As ScriptProcessor In _Processors
             P.QueueStatusCommands()
         Next
@@ -289,11 +289,11 @@ Friend Class ScriptingManager : Implements IAppSupportObject
 #End Region
 
 #Region "IAppSupportObject"
-    Private Sub ResetToDefaults()
+    Private Sub ResetToDefaults() Implements IAppSupportObject.ResetToDefaults
     End Sub
     Private Sub Shutdown() Implements IAppSupportObject.Shutdown
     End Sub
-    Private Sub Synchronize()
+    Private Sub Synchronize() Implements IAppSupportObject.Synchronize
     End Sub
 #End Region
 
