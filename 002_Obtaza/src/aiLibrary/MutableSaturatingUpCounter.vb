@@ -44,8 +44,9 @@ Namespace aiLibrary
             ' The value never goes below zero here, so this subtraction cannot overflow. With
             ' Value = MaxValue - 5, Space is 5.
             Dim Space As Int64 = Int64.MaxValue - Me._Value
-            ' This guard keeps the addition below from raising OverflowException.
-            If Space <= ValueToSum Then Exit Sub
+            ' A sum that would reach MaxValue stops there, which also keeps the addition below
+            ' from raising OverflowException.
+            If Space <= ValueToSum Then Me._Value = Int64.MaxValue : Exit Sub
             Me._Value += ValueToSum
         End Sub
 

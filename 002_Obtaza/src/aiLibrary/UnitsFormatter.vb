@@ -105,14 +105,14 @@ Public Class UnitsFormatter
         ' For values of 1 or more, the decimals fill the sig figs left after the integer part:
         ' 1.234 with SigFigs 3 gives 2 decimals, "1.23".
         Dim digits As Long = SigFigs - N
-        ' Below 1, leading zeros count as decimals. 0.000325 with SigFigs 3 gives 4 + 3 = 7
-        ' decimals, "0.0003250", and trimming then gives "0.000325".
+        ' Below 1, leading zeros count as decimals. 0.000325 with SigFigs 3 gives 4 - 1 + 3 = 6
+        ' decimals, "0.000325".
         If signum < 0 Then
             ' Special case for 0.00123456789; had an extra digit
-            digits = -signum + SigFigs
+            digits = -signum - 1 + SigFigs
         End If
 
-        ' The MaxDigits cap beats SigFigs. 0.1234 with SigFigs 4 would need 5 decimals, is capped
+        ' The MaxDigits cap beats SigFigs. 0.1234 with SigFigs 4 would need 4 decimals, is capped
         ' to 2, and gives "0.12".
         If digits > MaxDigits Then
             digits = MaxDigits
@@ -412,12 +412,13 @@ Public Class UnitsFormatter
                         Result &= Terms(Digit).ToString() & CStr(IIf(UseFullNames, " microseconds", " µs"))
                 End Select
 
-                ' The separator follows every printed term. The Exit For paths leave before this
-                ' step.
+                ' The separator follows every printed term, and the last one is trimmed below.
+                ' The Exit For paths leave before this step.
                 If Spaces > 0 Then Result &= StrDup(Spaces, " "c)
                 Significance = True
             End If
         Next
+        Result = Result.TrimEnd(" "c)
 
         If IsNegative Then Return "-" & Result
         Return Result

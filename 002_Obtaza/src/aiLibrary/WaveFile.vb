@@ -42,7 +42,7 @@ Public Class WaveFile
             ' FileMode.Create truncates an existing file. The header, the fmt chunk and an empty
             ' data chunk are written before this returns.
             f = New FileStream(FileName, FileMode.Create, FileAccess.ReadWrite)
-            Return New WaveFile(f, WaveRIFF.Create(f, 2, 44100, 16))
+            Return New WaveFile(f, WaveRIFF.Create(f, NumChannels, SampleRate, BitsPerSample))
         Catch ex As Exception
             If Not f Is Nothing Then f.Close()
             f = Nothing
@@ -353,7 +353,7 @@ Public Class WaveFile
             Dim WaveChunks As New List(Of WaveChunk)
             ' The loop stops at whichever of RIFFLength and the file length comes first. If fewer
             ' than 8 bytes are left, WaveChunk.Parse throws.
-            Do While Offset < RIFFLength AndAlso Offset < f.Length
+            Do While Offset < RIFFLength + 8 AndAlso Offset < f.Length
                 Dim NextChunk As WaveChunk = WaveChunk.Parse(f, Offset)
                 If NextChunk Is Nothing Then Exit Do
                 WaveChunks.Add(NextChunk)

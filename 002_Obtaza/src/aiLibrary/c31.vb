@@ -26,9 +26,9 @@ Public Class C31
                 lBitValue = (((((sCompressed Xor &H80000000&) And &HFF000000&) - &H1000000&) >> 1) + ((Not sCompressed) + 1& And &HFFFFFF&)) Or &H80000000&
             End If
         End If
-        lBitValue = lBitValue And &H7FFFFFFE
+        lBitValue = lBitValue And &HFFFFFFFE&
         '-----< return true value >-----
-        Return BitConverter.ToSingle(BitConverter.GetBytes(Convert.ToInt32(lBitValue)), 0)
+        Return BitConverter.ToSingle(BitConverter.GetBytes(CUInt(lBitValue)), 0)
     End Function
 End Class
 End Namespace

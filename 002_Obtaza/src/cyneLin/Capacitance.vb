@@ -36,7 +36,7 @@ Public Class Capacitance
         If Freq.Value <= 0 Then Return ComplexNumber.Infinity
 
         ' Reactance magnitude is 1/(2*pi*f*C), so 1 µF at 1 kHz gives about 159 ohms.
-        Return New ComplexNumber(0, 1 / (Math.PI * 2 * Freq.Value * Value))
+        Return New ComplexNumber(0, -1 / (Math.PI * 2 * Freq.Value * Value))
     End Function
 
     Private ReadOnly Property Name() As String Implements IImpedance.Name

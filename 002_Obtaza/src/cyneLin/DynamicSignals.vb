@@ -624,7 +624,7 @@ Namespace cyneLin
         ''' </summary>
         ''' <param name="Digit">The actual digit to signal.</param>
         Public Sub New(ByVal Digit As Char, ByVal PulsesPerSecond As Frequency, ByVal BreakPercentage As Double)
-            MyClass.New(Digit, TimeInterval.InSeconds(BreakPercentage * PulsesPerSecond.Value / 100), TimeInterval.InSeconds((100 - BreakPercentage) * PulsesPerSecond.Value / 100))
+            MyClass.New(Digit, TimeInterval.InSeconds((100 - BreakPercentage) / PulsesPerSecond.Value / 100), TimeInterval.InSeconds(BreakPercentage / PulsesPerSecond.Value / 100))
         End Sub
 
 
