@@ -72,8 +72,9 @@ Namespace cyneLin
       _Meter = New MeterManager(Me)
 
       ' The special function fixes each generator's extra role. ToneA carries FSK, which is why
-      ' the FSK setup writes ToneA registers. ToneB carries AM, and ToneC and ToneD carry MF.
-      _ToneA = New ToneGenerator(SignalMask.ToneA, ToneGenerator.SpecialFunction.FSK_Generator, Me)
+      ' the FSK setup writes ToneA registers, and is the AM carrier. ToneB is the AM modulator,
+      ' and ToneC and ToneD carry MF.
+      _ToneA = New ToneGenerator(SignalMask.ToneA, ToneGenerator.SpecialFunction.FSK_Generator Or ToneGenerator.SpecialFunction.AM_Carrier, Me)
       _ToneB = New ToneGenerator(SignalMask.ToneB, ToneGenerator.SpecialFunction.AM_Modulator, Me)
       _ToneC = New ToneGenerator(SignalMask.ToneC, ToneGenerator.SpecialFunction.MF_Generator, Me)
       _ToneD = New ToneGenerator(SignalMask.ToneD, ToneGenerator.SpecialFunction.MF_Generator, Me)

@@ -297,6 +297,26 @@ Namespace cyneLin
             ' ChannelMarkI.
             MyBase.Open(Medium, _Channel)
         End Sub
+        ''' <summary>
+        ''' As the AI-5620 does: the impedances are published, the support script started and the
+        ''' support objects synchronized before the heartbeat. The script's Start notification
+        ''' starts the time base.
+        ''' </summary>
+        Protected Overrides Sub Initialize()
+            MyBase.Initialize()
+            If IsCorrupted Then Exit Sub
+            _TelInt.FixedImpedancesAvailable = New ObjectModel.ReadOnlyCollection(Of Impedance)({Impedance.Resistive_600, Impedance.Resistive_900, Impedance.TBR_21, Impedance.German_ZR})
+            _Channel.PacketHandler = AddressOf Support.ReceivedPacketHandler
+            Trace.Add("Starting AI-7280 Support script")
+            Support.Initialize()
+            Trace.Add("Synchronizing device state")
+            For Each F In Me.GetType.GetFields(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic)
+                Dim SupportObject As IAppSupportObject = TryCast(F.GetValue(Me), IAppSupportObject)
+                If SupportObject IsNot Nothing Then SupportObject.Synchronize()
+            Next
+            StartHeartBeat(100, 10)
+            Trace.Add("Initialization Complete")
+        End Sub
 #End Region
 
 #Region " Delayed command responses "

@@ -39,9 +39,9 @@ Namespace cyneLin
             FSK_Generator = 4
             MF_Generator = 8
             ''' <summary>
-            ''' The generator that would carry DTMF on a device whose DTMF comes from elsewhere.
+            ''' Tone A of a unit that makes DTMF elsewhere: it carries both AM and FSK.
             ''' </summary>
-            DTMF_Gen_Unused = 16
+            DTMF_Gen_Unused = AM_Carrier Or FSK_Generator
         End Enum
         '
         Private _Name As String = ""
