@@ -1375,9 +1375,9 @@ Namespace cyneLin
         End Get
       End Property
 
-      Public Sub GetMeasurements(ByRef UnFilteredLevel As SignalLevel, ByRef FilteredLevel As SignalLevel, ByRef Freq As Frequency,
-                                 ByRef NotchLevel As SignalLevel, ByRef LineVoltage As DCVoltage, ByRef LoopCurrent As DCCurrent,
-                                 ByRef CommonModeVoltage As DCVoltage)
+      Public Sub GetMeasurements(<System.Runtime.InteropServices.Out()> ByRef UnFilteredLevel As SignalLevel, <System.Runtime.InteropServices.Out()> ByRef FilteredLevel As SignalLevel, <System.Runtime.InteropServices.Out()> ByRef Freq As Frequency,
+                                 <System.Runtime.InteropServices.Out()> ByRef NotchLevel As SignalLevel, <System.Runtime.InteropServices.Out()> ByRef LineVoltage As DCVoltage, <System.Runtime.InteropServices.Out()> ByRef LoopCurrent As DCCurrent,
+                                 <System.Runtime.InteropServices.Out()> ByRef CommonModeVoltage As DCVoltage)
         ' All seven values are queued and released together so they come from one exchange.
         With _App
           Dim FLvl = .Queue_HopGet("Measure.FilteredLevel", 0.0, Nothing)

@@ -2142,9 +2142,9 @@ Unsupported:
             Public Sub GetMeasurements(ByRef Level As SignalLevel, ByRef Freq As Frequency) Implements ISignalMeter.GetMeasurements
                 GetMeasurements(Level, Freq, Nothing, Nothing, Nothing, Nothing)
             End Sub
-            Public Sub GetMeasurements(ByRef Level As SignalLevel, ByRef Freq As Frequency, ByRef _
-                                        NotchLevel As SignalLevel, ByRef LineVoltage As DCVoltage, _
-                                        ByRef LoopCurrent As DCCurrent, ByRef UnbalancedCurrent As DCCurrent)
+            Public Sub GetMeasurements(<System.Runtime.InteropServices.Out()> ByRef Level As SignalLevel, <System.Runtime.InteropServices.Out()> ByRef Freq As Frequency, <System.Runtime.InteropServices.Out()> ByRef _
+                                        NotchLevel As SignalLevel, <System.Runtime.InteropServices.Out()> ByRef LineVoltage As DCVoltage, _
+                                        <System.Runtime.InteropServices.Out()> ByRef LoopCurrent As DCCurrent, <System.Runtime.InteropServices.Out()> ByRef UnbalancedCurrent As DCCurrent)
                 With _App
                     ' All six values are queued and read back in one exchange. Levels are in Vrms,
                     ' line voltage in volts, and currents in milliamps.
