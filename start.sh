@@ -11,5 +11,5 @@ cp stubs/ftd2xx/libFTD2XX.DLL.so build/program/
 coproc INSTRUMENT { OBTAZA_INSTRUMENT_PORT=0 exec dotnet build/instrument/Instrument.dll; }
 trap 'kill $INSTRUMENT_PID 2>/dev/null' EXIT
 read -r line <&"${INSTRUMENT[0]}"
-export OBTAZA_INSTRUMENT_PORT=${line##*:} MONO_IOMAP=all
+export OBTAZA_INSTRUMENT_PORT=${line##*:} MONO_IOMAP=all FONTCONFIG_FILE=$PWD/001_Obtaza/src/fonts.conf
 mono build/program/Obtaza.Demo.exe

@@ -13,7 +13,7 @@ namespace Obtaza
             //Ringout stuff
             RingingBurst r = new RingingBurst(SignalLevel.InVrms(60), Frequency.InHz(22), DCVoltage.InVolts(48), TimeInterval.InSeconds(1));
             FSKCallerIDData d = TIA.CallSetupMessage(new CallerIDDateTime(12, 15, 09, 0), "Example Caller", "5550100123");
-            FSKPhysicalSettings p = FSKPhysicalSettings.GetDefaults(CallerIDStandardBody.TIA, SignalLevel.IndBV(-8), UnitlessQuantity.IndB(-2));
+            FSKPhysicalSettings p = FSKPhysicalSettings.GetDefaults(CallerIDStandardBody.TIA_Telecordia, SignalLevel.IndBV(-8), UnitlessQuantity.IndB(-2));
             FSKCallerIDTransmission t = new FSKCallerIDTransmission(d, 100, 140, 1, 3, p);
             //NOW Generate the whole shebang
             TimeStamp generateAt = _7280.Time.Now() + TimeInterval.InMilliseconds(500);
@@ -22,13 +22,13 @@ namespace Obtaza
             _7280.FSKGenerator.Generate(t, generateAt + r.Duration + TimeInterval.InMilliseconds(200));
             // Blocks up to 5 seconds; the scheduled ring and FSK together must finish inside that
             // window.
-            _7280.Wait.Until(ActionType.Done, TimeInterval.InSeconds(5));
+            _7280.Wait.Until(ActionType.FSK_Generator_Finished, TimeInterval.InSeconds(5));
         }
 
         public static void Send_CAS_CallerID(AI7280_CO_Simulator _7280)
         {
             CAS cas = new CAS(SignalLevel.IndBm(-5), TimeInterval.InMilliseconds(80));
-            FSKPhysicalSettings p = FSKPhysicalSettings.GetDefaults(CallerIDStandardBody.TIA, SignalLevel.IndBV(-8), UnitlessQuantity.IndB(-2));
+            FSKPhysicalSettings p = FSKPhysicalSettings.GetDefaults(CallerIDStandardBody.TIA_Telecordia, SignalLevel.IndBV(-8), UnitlessQuantity.IndB(-2));
             FSKData d = ETSI.CallSetupMessage(CallerIDDateTime.Now(), "John Doe", "5551234");
             FSKCallerIDTransmission t = new FSKCallerIDTransmission(d, 100, 140, 1, 3, p);
             // Configured ahead of time so the generator only needs a start time once the alert
@@ -42,8 +42,8 @@ namespace Obtaza
 
         public static void Send_CallerID_With_Bad_Checksum(AI7280_CO_Simulator _7280)
         {
-            FSKPhysicalSettings p = FSKPhysicalSettings.GetDefaults(CallerIDStandardBody.TIA, SignalLevel.IndBV(-8), UnitlessQuantity.IndB(-2));
-            FSKData d = TIA.CallSetupMessage(CallerIDDateTime.Now(), TIA.ReasonForAbsence.NotSpecified, "5551234");
+            FSKPhysicalSettings p = FSKPhysicalSettings.GetDefaults(CallerIDStandardBody.TIA_Telecordia, SignalLevel.IndBV(-8), UnitlessQuantity.IndB(-2));
+            FSKData d = TIA.CallSetupMessage(CallerIDDateTime.Now(), TIA.ReasonForAbsence.Out_Of_Area, "5551234");
             //Munge the checksum - check every device rigidly enforces the checksum
             byte b = d.GetByte(d.ByteCount - 1);
             // Lowers the last byte by one; the mask wraps 0 to 255 instead of going negative.
@@ -56,7 +56,7 @@ namespace Obtaza
 
         public static void Send_CallerID_With_Stopbit_Stuffing(AI7280_CO_Simulator _7280)
         {
-            FSKData d = TIA.CallSetupMessage(CallerIDDateTime.Now(), TIA.ReasonForAbsence.NotSpecified, "5551234");
+            FSKData d = TIA.CallSetupMessage(CallerIDDateTime.Now(), TIA.ReasonForAbsence.Out_Of_Area, "5551234");
             FSKCallerIDTransmission TX = new FSKCallerIDTransmission(d, 0, 100, 1, 2, FSKPhysicalSettings.GetDefaults(), ElongateStopBits);
             _7280.FSKGenerator.Generate(TX);            
         }

@@ -4,7 +4,6 @@ using System.Data;
 using System.Drawing;
 using System.Text;
 using System.Windows.Forms;
-using Obtaza.cyneLin.Generators;
 using Obtaza.cyneLin;
 using Obtaza.cyneLin.BaseClasses;
 
@@ -90,7 +89,7 @@ namespace Obtaza
                     return;
                 }
 
-                _5620.Protection.Reset();
+                _5620.Protection.ResetToDefaults();
             }
             catch (Exception ex)
             {

@@ -1,7 +1,7 @@
 using System;
 using System.ComponentModel;
 using System.Windows.Forms;
-using Obtaza.cyneLin.AI5620_TE_Simulator;
+using static Obtaza.cyneLin.AI5620_TE_Simulator;
 
 namespace Obtaza.Controls
 {

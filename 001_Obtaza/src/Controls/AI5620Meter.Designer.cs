@@ -1,6 +1,5 @@
 using System;
 using System.Windows.Forms;
-using Obtaza.Util;
 using Obtaza.cyneLin;
 
 namespace Obtaza.Controls

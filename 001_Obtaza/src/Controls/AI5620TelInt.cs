@@ -1,6 +1,6 @@
 using System;
 using System.Windows.Forms;
-using Obtaza.cyneLin.AI5620_TE_Simulator;
+using static Obtaza.cyneLin.AI5620_TE_Simulator;
 using Obtaza.cyneLin;
 
 namespace Obtaza.Controls

@@ -3,7 +3,7 @@ using System.Drawing;
 using System.ComponentModel;
 using System.Windows.Forms;
 using Obtaza.cyneLin;
-using Obtaza.cyneLin.AI7280_CO_Simulator;
+using static Obtaza.cyneLin.AI7280_CO_Simulator;
 
 namespace Obtaza.Controls
 {

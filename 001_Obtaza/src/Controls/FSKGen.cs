@@ -10,7 +10,7 @@ namespace Obtaza.Controls
 
             // Controls start from the Bellcore defaults at a 100 mV RMS level. The user can edit
             // them before generating.
-            var defaults = Obtaza.cyneLin.FSKPhysicalSettings.GetDefaults(Obtaza.cyneLin.CallerIDStandardBody.BELLCORE, Obtaza.cyneLin.SignalLevel.InVrms(100.0e-3));
+            var defaults = Obtaza.cyneLin.FSKPhysicalSettings.GetDefaults(Obtaza.cyneLin.CallerIDStandardBody.TIA_Telecordia, Obtaza.cyneLin.SignalLevel.InVrms(100.0e-3));
 
             level_Mark.Level = defaults.MarkLevel;
             level_Space.Level = defaults.SpaceLevel;

@@ -35,7 +35,7 @@ namespace Obtaza.Controls
             timer_Update.Enabled = this.Enabled;
             if (!this.Enabled)
             {
-                this.UpdateLineState(cyneLin.Telephone_Line_State.DisconnectAndRelease, false);
+                this.UpdateLineState(cyneLin.Telephone_Line_State.Disconnected, false);
                 this.UpdateBasicMeasurements(cyneLin.SignalLevel.InVrms(0), cyneLin.Frequency.InHz(0), cyneLin.DCVoltage.InVolts(0), cyneLin.DCCurrent.InAmps(0));                    
             }
         }
@@ -69,16 +69,16 @@ namespace Obtaza.Controls
             {
                 switch (State)
                 {
-                    case cyneLin.Telephone_Line_State.DisconnectAndRelease:
+                    case cyneLin.Telephone_Line_State.Disconnected:
                         pic_LineState.Image = Resources.Tel_Disconnect;
                         break;
-                    case cyneLin.Telephone_Line_State.LineInUse:
+                    case cyneLin.Telephone_Line_State.In_Use:
                         pic_LineState.Image = Resources.Tel_LineInUse;
                         break;
-                    case cyneLin.Telephone_Line_State.OffHook:
+                    case cyneLin.Telephone_Line_State.Off_Hook:
                         pic_LineState.Image = Resources.Tel_OffHook;
                         break;
-                    case cyneLin.Telephone_Line_State.OnHook:
+                    case cyneLin.Telephone_Line_State.On_Hook:
                         pic_LineState.Image = Resources.Tel_OnHook;
                         break;
                     // An unlisted state keeps the previous image, but the label below still shows

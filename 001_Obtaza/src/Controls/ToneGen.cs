@@ -93,7 +93,7 @@ namespace Obtaza.Controls
                 if (this.Tone == null)
                     return;
 
-                string Status = Tone.Name;
+                string Status = Tone.ResourceName;
 
                 // Both flags can be set at once, giving for example "Name (Active) RESERVED".
                 if (Tone.IsActive)

@@ -1,7 +1,7 @@
 using System;
 using System.Windows.Forms;
 using Obtaza.cyneLin;
-using Obtaza.cyneLin.AI7280_CO_Simulator;
+using static Obtaza.cyneLin.AI7280_CO_Simulator;
 
 namespace Obtaza.Controls
 {
