@@ -1,6 +1,6 @@
 // Stand-in for the AI-7280 CO simulator's firmware and support script: Timer.Slow, the scheduler
 // (each Scheduler.Action write schedules "HOP number := Parameter"), the line feed, ringing and
-// metering pulses, the pattern, activator (FSK / MF bursts) and main processes, notifications
+// metering pulses, the echo taps, the pattern, activator (FSK / MF bursts) and main processes, notifications
 // (Start, On/Off, FS/FE, MS/ME, PS/PE, DTMF) as MarkI long-binary packets, FSK message packets,
 // the DTMF capture FIFO, and AC / DC capture with downloads built from what was on the line.
 using System.Text;
@@ -37,7 +37,8 @@ class Ai7280 : Device
     int MeterPulsesLeft(double abs)
     {
         double rep = Math.Max(V("MeterPulse.Repeat"), V("MeterPulse.Duration")) / 1000;
-        return mpCount <= 0 || rep <= 0 ? 0 : Math.Max(0, mpCount - (int)Math.Floor((abs - mpStart) / rep));
+        if (mpCount < 0) return -1;                    // a negative count repeats until stopped
+        return mpCount == 0 || rep <= 0 ? 0 : Math.Max(0, mpCount - (int)Math.Floor((abs - mpStart) / rep));
     }
 
     public override IEnumerable<Tone> Generated(double abs)
@@ -45,8 +46,14 @@ class Ai7280 : Device
         foreach (var t in base.Generated(abs)) yield return t;
         if (On("Ring.Enable")) yield return new Tone(V("Ring.Freq"), V("Ring.Level"), "ring", V("Ring.DCLevel"));
         double rep = Math.Max(V("MeterPulse.Repeat"), V("MeterPulse.Duration")) / 1000;
-        if (MeterPulsesLeft(abs) > 0 && (abs - mpStart) % rep < V("MeterPulse.Duration") / 1000)
+        if (MeterPulsesLeft(abs) != 0 && (abs - mpStart) % rep < V("MeterPulse.Duration") / 1000)
             yield return new Tone(V("MeterPulse.Freq"), V("MeterPulse.Level"), "mp");
+        // echo generator: each tap (Echo.Index 1..3) returns what the far end sent Delay ms ago, times Gain
+        if (On("Echo.Enable"))
+            for (int i = 1; i <= 3; i++)
+                if (At("Echo.Gain", i) != 0)
+                    foreach (var t in Program.Line.FarEnd(this, abs - At("Echo.Delay", i) / 1000))
+                        yield return t with { L = t.L * Math.Abs(At("Echo.Gain", i)) };
     }
 
     protected override double? Computed(string p, double abs) => p switch
@@ -62,7 +69,7 @@ class Ai7280 : Device
         "mfgen.active" => Mf != null ? 1 : 0,
         "status.a" => (On("Noise.Enable") ? 1 : 0) | (On("ToneA.Enable") ? 2 : 0) | (On("ToneB.Enable") ? 4 : 0) | (On("ToneC.Enable") ? 8 : 0)
                       | (On("ToneD.Enable") ? 0x10 : 0) | (Fsk != null ? 0x20 : 0) | (Mf != null ? 0x40 : 0)
-                      | (On("Ring.Enable") || Pat != null && (Pat.Mask & 32) != 0 ? 0x80 : 0) | (MeterPulsesLeft(abs) > 0 ? 0x200 : 0),
+                      | (On("Ring.Enable") || Pat != null && (Pat.Mask & 32) != 0 ? 0x80 : 0) | (MeterPulsesLeft(abs) != 0 ? 0x200 : 0),
         "accap.index" => ac == null ? 0 : ac.Samples(abs) % ac.Loop,
         "accap.count" => ac == null ? 0 : ac.Left(abs),
         "dccap.index" => dc == null ? 0 : dc.Samples(abs) % dc.Loop,

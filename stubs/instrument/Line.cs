@@ -38,6 +38,9 @@ class Line(Ai5620 te, Ai7280 co)
         return all.Where(d => Sees(viewer, d, source)).SelectMany(d => d.Generated(now));
     }
 
+    // What the other instrument puts on the line, as it was at the given time.
+    public IEnumerable<Tone> FarEnd(Device viewer, double abs) => all.Where(d => d != viewer && d.OnLine).SelectMany(d => d.Generated(abs));
+
     public void DeliverFsk(Device from, FskBurst b)
     {
         var message = b.Decode();

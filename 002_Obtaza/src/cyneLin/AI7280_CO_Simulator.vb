@@ -682,7 +682,7 @@ Namespace cyneLin
                     ' because the next item has moved into the removed slot.
                     Do While iter < .Count
                         Dim n As NotificationWithTime = .Item(iter)
-                        If n.Time.DeviceTime >= t.DeviceTime Then
+                        If n.Time.DeviceTime <= t.DeviceTime Then
                             .RemoveAt(iter)
                             ' Delivery goes to every instance field of this object whose value
                             ' implements INotificationRecipient, found by reflection. A new

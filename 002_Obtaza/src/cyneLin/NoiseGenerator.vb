@@ -59,8 +59,9 @@ Namespace cyneLin
         Public Sub Generate(ByVal Level As SignalLevel, ByVal AtTime As TimeStamp)
             CheckIfWeCanStartTransmission()
             CheckLevel(Level)
-            _NoiseApp.StartNoise(Level, AtTime)
+            ' Pending first: an immediate start reports itself before StartNoise returns.
             _State = SignalGeneratorState.Pending_Transmission
+            _NoiseApp.StartNoise(Level, AtTime)
         End Sub
 
         Private Sub CheckLevel(ByVal Level As SignalLevel)

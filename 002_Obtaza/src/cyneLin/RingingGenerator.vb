@@ -251,10 +251,11 @@ Namespace cyneLin
             If Not Pattern Is Nothing Then
                 ' AtTime is only used on the pattern path. Continuous ringing starts when the
                 ' queued Enable is released.
-                _RingApp.StartRingingPattern(CDbl(StartingPhase), Pattern, AtTime)
                 _Pattern = True
-                ' The state stays pending until the pattern generator reports that it started.
+                ' The state stays pending until the pattern generator reports that it started;
+                ' it is set first, as that report can arrive before the start call returns.
                 _State = SignalGeneratorState.Pending_Transmission
+                _RingApp.StartRingingPattern(CDbl(StartingPhase), Pattern, AtTime)
             Else
                 With _App
                     ' Enable and phase are queued and released together.
