@@ -24,7 +24,7 @@ namespace Obtaza.Tests
         /// Runs the action on its own STA thread, as the program's UI thread would, and fails
         /// rather than hangs if it never returns.
         /// </summary>
-        static void OnUIThread(Action Action)
+        internal static void OnUIThread(Action Action)
         {
             Exception Failure = null;
             var T = new Thread(() =>
@@ -39,7 +39,7 @@ namespace Obtaza.Tests
             if (Failure != null) throw new Exception(Failure.Message, Failure);
         }
 
-        static T Find<T>(Control Parent, string Name) where T : Control
+        internal static T Find<T>(Control Parent, string Name) where T : Control
         {
             return (T)Parent.Controls.Find(Name, true).Single();
         }
@@ -48,7 +48,7 @@ namespace Obtaza.Tests
         /// Clicks the button and answers each message box the click opens as a user would, with
         /// OK; returns the texts of those boxes.
         /// </summary>
-        static List<string> Click(Button Button)
+        internal static List<string> Click(Button Button)
         {
             var Texts = new List<string>();
             var Answer = new System.Windows.Forms.Timer { Interval = 200 };
@@ -66,7 +66,7 @@ namespace Obtaza.Tests
             return Texts;
         }
 
-        static DemoForm ShowForm()
+        internal static DemoForm ShowForm()
         {
             var Form = new DemoForm();
             Form.Show();
