@@ -13,7 +13,7 @@ class Ai7280 : Device
         {
             ("TelInt.Voltage", 48), ("TelInt.Current", 26), ("TelInt.HookThreshold", 10), ("Measure.Smoothing", 0.998), ("Measure.DCSmoothing", 0.994),
             ("ACCap.Mode", 1), ("Source.Meter", 1), ("Source.Analyzer", 1), ("DTMF.FreqTol", 1.5), ("DTMF.MinLevel", 0.01), ("FSK.LevelThreshold", 0.01),
-            ("Ring.Freq", 25), ("MeterPulse.Freq", 12000), ("MeterPulse.Level", 0.5), ("MeterPulse.Duration", 100), ("MeterPulse.Repeat", 1000),
+            ("Ring.Freq", 22), ("Ring.Level", 60), ("Ring.DCLevel", 48), ("MeterPulse.Freq", 12000), ("MeterPulse.Level", 0.5), ("MeterPulse.Duration", 100), ("MeterPulse.Repeat", 1000),
             ("ToneA.Freq", 1000), ("ToneB.Freq", 1000), ("ToneC.Freq", 1000), ("ToneD.Freq", 1000),
         }) SetV(p, x);
         Caps["dtmfcap"] = new();

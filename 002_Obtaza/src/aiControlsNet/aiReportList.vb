@@ -150,10 +150,11 @@ Public Class aiReportList
         Me.UpdateStyles()
     End Sub
     ''' <summary>
-    ''' Handles follow a new list assigned through List, because the field is WithEvents.
+    ''' Handles follow a new list assigned through List, because the field is WithEvents. A list
+    ''' changed on another thread (a channel's trace) repaints on the control's own thread.
     ''' </summary>
     Private Sub BackgroundChange() Handles _List.Changed, _ColourScheme.Changed
-        Invalidate()
+        If InvokeRequired Then BeginInvoke(New MethodInvoker(AddressOf Invalidate)) Else Invalidate()
     End Sub
 End Class
 End Namespace
