@@ -1,6 +1,6 @@
 // Stand-in for the AI-5620 TE simulator's firmware and support script: TimerA, the scheduler
 // (actions commit at the end of each command line), hook / disconnect / pulse dialling on the
-// line, FSK, MF, noise and pattern generators with their E: script messages, status packets on
+// line, FSK, MF, noise and pattern generators with their E: script messages, echo taps, status packets on
 // port 3, script messages on port 4, FSK message data on port 7 (MarkII frames), line-state and
 // reversal events, DTMF / CAS / ringing / metering-pulse capture FIFOs with S: messages, FSK
 // decoding, and power protection.
@@ -35,11 +35,24 @@ class Ai5620 : Device
     readonly List<bool> fskBits = new();
     bool actionWritten, pulseBreak;
     int lastState = -1, lastPolarity = 1, pulseLeft, fskRef;
-    double nextStatus, pulseNext, lastTimer;
+    double nextStatus, pulseNext, pulseStart = -1, lastTimer;
     Dictionary<string, double> dtmf, cas, ring, mp;
 
     public override bool OnLine => (int)V("Signal.TelIntSource") is 1 or 3;   // generators, or generators + audio in
     public bool HookClosed => On("TelInt.OffHook") && !pulseBreak && !On("TelInt.Disconnect");
+
+    bool echoing;
+
+    public override IEnumerable<Tone> Generated(double abs)
+    {   // echo generator: each tap (Echo.Index 1..3) returns what the far end sent Delay ms ago, times Gain
+        foreach (var t in base.Generated(abs)) yield return t;
+        if (!On("Echo.Enable") || echoing) yield break;
+        echoing = true;                                 // an echo of this unit's own echo is not sent back again
+        var back = Enumerable.Range(1, 3).Where(i => At("Echo.Gain", i) != 0).SelectMany(i => Program.Line.FarEnd(this, abs - At("Echo.Delay", i) / 1000)
+                                         .Select(t => t with { L = t.L * Math.Abs(At("Echo.Gain", i)) })).ToList();
+        echoing = false;
+        foreach (var t in back) yield return t;
+    }
 
     int LineState()
     {
@@ -119,10 +132,9 @@ class Ai5620 : Device
     protected override void FskEvent(bool started, double abs) => Event(started ? 208 : 209, abs, 0);
 
     void StartPulse(int transitions, double abs)
-    {
+    {   // the started event follows on the next tick, after the reply to the command that started it
         pulseLeft = transitions;
-        pulseNext = abs;
-        Event(204, abs, 0);
+        pulseNext = pulseStart = abs;
     }
 
     void Do(int action, double par, double t)
@@ -156,6 +168,7 @@ class Ai5620 : Device
             sched.Remove(e);
             Do(e.action, e.par, Math.Max(e.at, e.queued));
         }
+        if (pulseStart >= 0) { Event(204, pulseStart, 0); pulseStart = -1; }
         while (pulseLeft > 0 && abs >= pulseNext)
         {   // break and make alternate; done after the last transition
             pulseBreak = !pulseBreak;

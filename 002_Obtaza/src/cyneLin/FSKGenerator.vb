@@ -165,9 +165,10 @@ Namespace cyneLin
             ' Configure must have run since the last Synchronize, because Synchronize clears this
             ' flag.
             If Not _IsConfigured Then Throw New NotSupportedException("Cannot start FSK generator since it has not yet configured with an FSK transmission")
-            _AppGen.Start(AtTime)
-            ' State stays Pending until the Started notification arrives.
+            ' State stays Pending until the Started notification arrives, which can be before
+            ' Start returns.
             _State = SignalGeneratorState.Pending_Transmission
+            _AppGen.Start(AtTime)
         End Sub
 
         ''' <summary>

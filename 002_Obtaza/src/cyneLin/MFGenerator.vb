@@ -138,9 +138,9 @@ Namespace cyneLin
                     End If
                 Next
                 ' The whole string goes out in one start command. State stays Pending until the
-                ' Started notification.
-                _MFAPP.StartMFGenerator(GeneratorLeg, AtTime)
+                ' Started notification; it is set first, as that can arrive before the call returns.
                 _State = SignalGeneratorState.Pending_Transmission
+                _MFAPP.StartMFGenerator(GeneratorLeg, AtTime)
             End With
         End Sub
 
@@ -161,8 +161,8 @@ Namespace cyneLin
             ' Always uses slot 0 and symbol "1", overwriting whatever a previous sequence loaded
             ' there.
             _MFAPP.LoadSymbol(0, Signal, Duration, Nothing)
-            _MFAPP.StartMFGenerator(ValidSymbols(0), AtTime)
             _State = SignalGeneratorState.Pending_Transmission
+            _MFAPP.StartMFGenerator(ValidSymbols(0), AtTime)
         End Sub
 
         ''' <summary>

@@ -37,10 +37,11 @@ Namespace cyneLin
                     Throw New ResourceConflictException("Cannot start pulse dialing when telephone interface is on hook.")
                 End If
                 'Configure generator
+                ' State becomes Active only when the Started notification arrives, which can be
+                ' before the start call returns.
+                _State = SignalGeneratorState.Pending_Transmission
                 _PulseApp.StartPulseDialing(.AverageMakeInterval, .AverageBreakInterval, .BreakIntervalCount, AtTime)
             End With
-            ' State becomes Active only when the Started notification arrives.
-            _State = SignalGeneratorState.Pending_Transmission
         End Sub
 
         Public Sub Generate(ByVal Digit As PulseDialingDigit)
