@@ -154,9 +154,16 @@ Namespace cyneLin
                 Mask = Mask Or CurGen.Mask
             Next
 
-            _SignalApp.StartPattern(Mask, Pattern, AtTime)
-            ' Active and the pattern flag are set only by the Started notification.
+            ' Active and the pattern flag are set only by the Started notification, which can arrive
+            ' before StartPattern returns; a pattern the device refuses leaves the state as it was.
+            Dim Before = _State
             _State = SignalGeneratorState.Pending_Transmission
+            Try
+                _SignalApp.StartPattern(Mask, Pattern, AtTime)
+            Catch
+                _State = Before
+                Throw
+            End Try
         End Sub
 
         Private Sub Generate(ByVal Tones() As ToneGenerator, ByVal Pattern As ISignalPattern)
