@@ -79,21 +79,6 @@ Public Class AI5620Tests
         Return TimeInterval.InMilliseconds(Value)
     End Function
 
-    ''' <summary>Polls every 20 ms until the condition holds or the time runs out.</summary>
-    Private Shared Function Within(Seconds As Double, Condition As Func(Of Boolean)) As Boolean
-        Dim sw = Stopwatch.StartNew()
-        Do
-            If Condition() Then Return True
-            Threading.Thread.Sleep(20)
-        Loop While sw.Elapsed.TotalSeconds < Seconds
-        Return Condition()
-    End Function
-
-    ''' <summary>The signals of one type a unit has detected so far, in time order.</summary>
-    Private Shared Function Seen(Of T)(List As DetectedSignalList) As List(Of T)
-        Return List.Cast(Of IDetectedSignal).OfType(Of T).ToList()
-    End Function
-
     ''' <summary>Level (Vrms) and frequency (Hz) the AI-7280's meter reads on the line.</summary>
     Private Function FarEnd() As Tuple(Of Double, Double)
         Dim Level As SignalLevel = Nothing, Freq As Frequency = Nothing

@@ -5,21 +5,6 @@
 <Collection("Instrument")>
 Public Class AI7280Tests
 
-    ''' <summary>Polls every 20 ms until the condition holds or the time runs out.</summary>
-    Private Shared Function Within(Seconds As Double, Condition As Func(Of Boolean)) As Boolean
-        Dim sw = Stopwatch.StartNew()
-        Do
-            If Condition() Then Return True
-            Threading.Thread.Sleep(20)
-        Loop While sw.Elapsed.TotalSeconds < Seconds
-        Return Condition()
-    End Function
-
-    ''' <summary>The signals of one type the AI-5620 has detected so far, in time order.</summary>
-    Private Shared Function Seen(Of T)(TE As AI5620_TE_Simulator) As List(Of T)
-        Return TE.DetectedSignals.Cast(Of IDetectedSignal).OfType(Of T).ToList()
-    End Function
-
     Private Shared Sub WithBoth(Test As Action(Of AI7280_CO_Simulator, AI5620_TE_Simulator))
         Dim CO = AI7280_CO_Simulator.Connect("SN120001")
         Dim TE As AI5620_TE_Simulator = Nothing
@@ -83,8 +68,8 @@ Public Class AI7280Tests
         WithBoth(
             Sub(CO, TE)
                 CO.RingGenerator.Generate(New Ringing(SignalLevel.InVrms(60), Frequency.InHz(25), DCVoltage.InVolts(48), Waveshape.Sinusoiodal), Pattern)
-                Assert.True(Within(OnTimes.Sum / 1000 + 3, Function() Seen(Of DetectedRingingBurst)(TE).Count >= OnTimes.Length))
-                Dim Bursts = Seen(Of DetectedRingingBurst)(TE)
+                Assert.True(Within(OnTimes.Sum / 1000 + 3, Function() Seen(Of DetectedRingingBurst)(TE.DetectedSignals).Count >= OnTimes.Length))
+                Dim Bursts = Seen(Of DetectedRingingBurst)(TE.DetectedSignals)
                 For i = 0 To OnTimes.Length - 1
                     Assert.InRange(Bursts(i).Duration.ValueInMilliseconds, OnTimes(i) - 60, OnTimes(i) + 60)
                     Assert.Equal(25.0, Bursts(i).Frequency.Value, 0)
@@ -98,7 +83,7 @@ Public Class AI7280Tests
                 Assert.True(Within(2, Function() Not CO.RingGenerator.IsActive))
                 TE.DetectedSignals.Clear()
                 Threading.Thread.Sleep(600)
-                Assert.Empty(Seen(Of DetectedRingingBurst)(TE))
+                Assert.Empty(Seen(Of DetectedRingingBurst)(TE.DetectedSignals))
             End Sub)
     End Sub
 
@@ -114,7 +99,7 @@ Public Class AI7280Tests
                     Assert.Equal(70.0, TE.Meter.UnFilteredLevel.ToVrms.Value, 1)
                     .StopGenerator()
                     Assert.False(.IsActive)
-                    Assert.True(Within(2, Function() Seen(Of DetectedRingingBurst)(TE).Count >= 1))
+                    Assert.True(Within(2, Function() Seen(Of DetectedRingingBurst)(TE.DetectedSignals).Count >= 1))
                     .ResetToDefaults()
                     Assert.Equal(60.0, .Level.ToVrms.Value, 1)
                     Assert.Equal(22.0, .Freq.Value, 1)
@@ -138,21 +123,21 @@ Public Class AI7280Tests
                     Assert.True(.IsActive)
                     Assert.False(.IsGeneratingIndefinitely)
                     Assert.True(Within(3, Function() Not .IsActive))
-                    Assert.True(Within(1, Function() Seen(Of DetectedMeteringPulse)(TE).Count >= 3))
-                    Dim Pulses = Seen(Of DetectedMeteringPulse)(TE)
+                    Assert.True(Within(1, Function() Seen(Of DetectedMeteringPulse)(TE.DetectedSignals).Count >= 3))
+                    Dim Pulses = Seen(Of DetectedMeteringPulse)(TE.DetectedSignals)
                     Assert.Equal(3, Pulses.Count)
                     Assert.Equal(12000.0, Pulses(0).Frequency.Value, 0)
                     Assert.InRange(Pulses(0).Duration.ValueInMilliseconds, 60, 140)
                     TE.DetectedSignals.Clear()
                     .Generate(Pulse, TimeInterval.InMilliseconds(250))
                     Assert.True(.IsGeneratingIndefinitely)
-                    Assert.True(Within(3, Function() Seen(Of DetectedMeteringPulse)(TE).Count >= 5))
+                    Assert.True(Within(3, Function() Seen(Of DetectedMeteringPulse)(TE.DetectedSignals).Count >= 5))
                     .StopGenerator()
                     Assert.False(.IsActive)
                     Threading.Thread.Sleep(300)
                     TE.DetectedSignals.Clear()
                     Threading.Thread.Sleep(500)
-                    Assert.Empty(Seen(Of DetectedMeteringPulse)(TE))
+                    Assert.Empty(Seen(Of DetectedMeteringPulse)(TE.DetectedSignals))
                 End With
             End Sub)
     End Sub
@@ -264,7 +249,7 @@ Public Class AI7280Tests
 
     ''' <summary>The sound caller ID messages the AI-5620 has decoded so far.</summary>
     Private Shared Function CallerIDs(TE As AI5620_TE_Simulator) As List(Of DetectedFSKTransmission)
-        Return Seen(Of DetectedFSKTransmission)(TE).Where(Function(x) TypeOf x.Data Is FSKCallerIDData AndAlso x.Data.Problems.Count = 0).ToList()
+        Return Seen(Of DetectedFSKTransmission)(TE.DetectedSignals).Where(Function(x) TypeOf x.Data Is FSKCallerIDData AndAlso x.Data.Problems.Count = 0).ToList()
     End Function
 
     <Fact>
@@ -308,7 +293,7 @@ Public Class AI7280Tests
                 Assert.NotNull(CO.Wait.Until(ActionType.FSK_Generator_Finished, TimeInterval.InSeconds(5)))
 
                 Assert.True(Within(1, Function() CallerIDs(TE).Count = 1))
-                Dim Ring = Seen(Of DetectedRingingBurst)(TE).Single
+                Dim Ring = Seen(Of DetectedRingingBurst)(TE.DetectedSignals).Single
                 Dim CID = CallerIDs(TE).Single
                 Assert.InRange(Ring.Duration.ValueInMilliseconds, 950, 1050)
                 Assert.InRange((CID.Time - (Ring.Time + Ring.Duration)).ValueInMilliseconds, 150, 250)
@@ -334,7 +319,7 @@ Public Class AI7280Tests
                 Assert.NotNull(CO.Wait.Until(ActionType.FSK_Generator_Finished, TimeInterval.InSeconds(5)))
 
                 Assert.True(Within(1, Function() CallerIDs(TE).Count = 1))
-                Dim Alert = Seen(Of DetectedCAS)(TE).Single
+                Dim Alert = Seen(Of DetectedCAS)(TE.DetectedSignals).Single
                 Dim CID = CallerIDs(TE).Single
                 Assert.InRange(Alert.Duration.ValueInMilliseconds, 60, 100)
                 Assert.InRange((CID.Time - (Alert.Time + Alert.Duration)).ValueInMilliseconds, 20, 80)
@@ -357,9 +342,9 @@ Public Class AI7280Tests
                 CO.FSKGenerator.Generate(TX)
                 Assert.NotNull(CO.Wait.Until(ActionType.FSK_Generator_Finished, TimeInterval.InSeconds(5)))
 
-                Assert.True(Within(1, Function() Seen(Of DetectedFSKTransmission)(TE).Count = 1))
+                Assert.True(Within(1, Function() Seen(Of DetectedFSKTransmission)(TE.DetectedSignals).Count = 1))
                 Assert.Empty(CallerIDs(TE))
-                Assert.Contains("checksum", Seen(Of DetectedFSKTransmission)(TE).Single.Data.Problems.Single.ToString)
+                Assert.Contains("checksum", Seen(Of DetectedFSKTransmission)(TE.DetectedSignals).Single.Data.Problems.Single.ToString)
             End Sub)
     End Sub
 
@@ -485,9 +470,9 @@ Public Class AI7280Tests
                 ' The DTMF pair of '5' in the 0.25 s on, 0.25 s off cadence of the patterns panel.
                 Dim Five As New MultiToneSignal("770 + 1336 Hz", SignalLevel.IndBm(-10), Frequency.InHz(770), Frequency.InHz(1336))
                 CO.PatternGenerator.Generate(Five, New RepeatingCadence("0.25 s on, 0.25 s off", TimeInterval.InMilliseconds(250), TimeInterval.InMilliseconds(250)))
-                Assert.True(Within(2, Function() Seen(Of DetectedDTMFDigit)(TE).Count >= 3))
+                Assert.True(Within(2, Function() Seen(Of DetectedDTMFDigit)(TE.DetectedSignals).Count >= 3))
                 Assert.True(CO.PatternGenerator.IsActive)
-                Assert.All(Seen(Of DetectedDTMFDigit)(TE), Sub(d)
+                Assert.All(Seen(Of DetectedDTMFDigit)(TE.DetectedSignals), Sub(d)
                                                               Assert.Equal("5"c, d.Key)
                                                               Assert.InRange(d.Duration.ValueInMilliseconds, 200, 300)
                                                           End Sub)
@@ -497,7 +482,7 @@ Public Class AI7280Tests
                 Threading.Thread.Sleep(300)
                 TE.DetectedSignals.Clear()
                 Threading.Thread.Sleep(600)
-                Assert.Empty(Seen(Of DetectedDTMFDigit)(TE))
+                Assert.Empty(Seen(Of DetectedDTMFDigit)(TE.DetectedSignals))
             End Sub)
     End Sub
 
@@ -553,8 +538,8 @@ Public Class AI7280Tests
             Sub(CO, TE)
                 CO.MFGenerator.Generate(DTMF.CreateDTMFDialing("5550100123", SignalLevel.IndBV(-8), UnitlessQuantity.IndB(3), 100 / 1000.0, TimeInterval.InMilliseconds(100), TimeInterval.InMilliseconds(200)))
                 Assert.NotNull(CO.Wait.Until(ActionType.MF_Generator_Completed, TimeInterval.InSeconds(5)))
-                Assert.True(Within(1, Function() Seen(Of DetectedDTMFDigit)(TE).Count >= 10))
-                Assert.Equal("5550100123", New String(Seen(Of DetectedDTMFDigit)(TE).Select(Function(d) d.Key).ToArray()))
+                Assert.True(Within(1, Function() Seen(Of DetectedDTMFDigit)(TE.DetectedSignals).Count >= 10))
+                Assert.Equal("5550100123", New String(Seen(Of DetectedDTMFDigit)(TE.DetectedSignals).Select(Function(d) d.Key).ToArray()))
             End Sub)
     End Sub
 

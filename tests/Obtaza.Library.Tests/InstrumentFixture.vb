@@ -26,3 +26,25 @@ End Class
 Public Class InstrumentCollection
     Implements ICollectionFixture(Of InstrumentFixture)
 End Class
+
+''' <summary>
+''' Waiting for the stand-in, and what a unit has detected.
+''' </summary>
+Public Module Instrument
+
+    ''' <summary>Polls every 20 ms until the condition holds or the time runs out.</summary>
+    Public Function Within(Seconds As Double, Condition As Func(Of Boolean)) As Boolean
+        Dim sw = Stopwatch.StartNew()
+        Do
+            If Condition() Then Return True
+            Threading.Thread.Sleep(20)
+        Loop While sw.Elapsed.TotalSeconds < Seconds
+        Return Condition()
+    End Function
+
+    ''' <summary>The signals of one type a unit has detected so far, in time order.</summary>
+    Public Function Seen(Of T)(List As DetectedSignalList) As List(Of T)
+        Return List.Cast(Of IDetectedSignal).OfType(Of T).ToList()
+    End Function
+
+End Module
