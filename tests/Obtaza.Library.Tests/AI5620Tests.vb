@@ -94,13 +94,6 @@ Public Class AI5620Tests
 #Region " General "
 
     <Fact>
-    Public Sub GeneralShowsModelUnitAndConnection()
-        Assert.Equal("AI-5620", TE.DeviceModel.ToString)
-        Assert.Equal("0000001400000001", TE.UnitID.ToString)
-        Assert.Equal("USB [Serial=SN140001 AI-5620 TE Simulator]", TE.ConnectedVia.ToString)
-    End Sub
-
-    <Fact>
     Public Sub ResetToDefaultSettingsPutsEveryPartBack()
         TE.TelInt.GoOffHook()
         TE.TelInt.ACImpedance = ResistiveImpedance.InOhms(900)
@@ -466,7 +459,7 @@ Public Class AI5620Tests
 
 #End Region
 
-#Region " Pulse dialing, terminated levels, status, protection "
+#Region " Pulse dialing, status, protection "
 
     <Fact>
     Public Sub PulseDialedDigitIsCountedByTheAI7280()
@@ -479,26 +472,6 @@ Public Class AI5620Tests
         Assert.True(Within(4, Function() Seen(Of DetectedPulseDialingDigit)(CO.DetectedSignals).Any))
         Assert.Equal("3"c, Seen(Of DetectedPulseDialingDigit)(CO.DetectedSignals).Single.Digit)
         Assert.False(TE.PulseDialingGenerator.IsActive)
-    End Sub
-
-    ''' <summary>
-    ''' The terminated-levels page: the generator level for 0.5 Vrms into 600 Ω behind the interface's
-    ''' AC impedance, sent on tone A and read back by the meter.
-    ''' </summary>
-    <Fact>
-    Public Sub TerminatedLevelSetsToneAFromTheACImpedance()
-        TE.TelInt.ACImpedance = TE.TelInt.FixedImpedancesAvailable(1)
-        Dim Desired = SignalLevel.InVrms(0.5), F = Frequency.InHz(1000)
-        Dim Result = SignalLevel.CalculateGeneratorLevel(Desired, F, TE.TelInt.ACImpedance, Impedance.Resistive_600)
-        Assert.Equal(SignalLevel.CalculateGeneratorLevel(Desired, F, Impedance.German_ZR, Impedance.Resistive_600).Value, Result.Value, 9)
-        Assert.True(Result.Value > Desired.Value)
-        TE.ToneA.StopGenerator()
-        TE.ToneA.Generate(New Tone(Result, F), Phase.InDegrees(0))
-        Assert.Equal(Result.ToVrms.Value, TE.ToneA.Level.ToVrms.Value, 4)
-        Dim Lvl As SignalLevel = Nothing, Freq As Frequency = Nothing
-        DirectCast(TE.Meter, ISignalMeter).GetMeasurements(Lvl, Freq)
-        Assert.Equal(1000.0, Freq.Value, 0)
-        Assert.Equal(Result.ToVrms.Value, Lvl.ToVrms.Value, 3)
     End Sub
 
     <Fact>

@@ -53,7 +53,6 @@ Public Class AI7280Tests
     ''' <summary>The cadences the ringing panel offers; the AI-5620 sees the bursts and gaps of the first cycle.</summary>
     <Theory>
     <InlineData("Single")>
-    <InlineData("NorthAmerican")>
     <InlineData("Double")>
     <InlineData("Triple")>
     Public Sub RingingCadenceReachesTheAI5620(Kind As String)
@@ -61,7 +60,6 @@ Public Class AI7280Tests
         Dim Pattern As Cadence = Nothing, OnTimes As Double() = Nothing, Gaps As Double() = {}
         Select Case Kind
             Case "Single" : Pattern = New Cadence("Single 1 second ring", TimeInterval.InSeconds(1.0)) : OnTimes = {1000}
-            Case "NorthAmerican" : Pattern = New RepeatingCadence("Standard North American Ringing", TimeInterval.InSeconds(2.0), TimeInterval.InSeconds(4.0)) : OnTimes = {2000}
             Case "Double" : Pattern = New RepeatingCadence("Double Ring", ms(500), ms(500), ms(500), TimeInterval.InSeconds(3.5)) : OnTimes = {500, 500} : Gaps = {500}
             Case "Triple" : Pattern = New RepeatingCadence("Triple Ring", ms(250), ms(250), ms(250), ms(250), ms(250), TimeInterval.InSeconds(3.0)) : OnTimes = {250, 250, 250} : Gaps = {250, 250}
         End Select
@@ -240,184 +238,6 @@ Public Class AI7280Tests
                     TE.TelInt.GoOnHook()
                     IO.File.Delete(P)
                 End Try
-            End Sub)
-    End Sub
-
-#End Region
-
-#Region " Examples (COExamples.cs, Sweeps.cs) "
-
-    ''' <summary>The sound caller ID messages the AI-5620 has decoded so far.</summary>
-    Private Shared Function CallerIDs(TE As AI5620_TE_Simulator) As List(Of DetectedFSKTransmission)
-        Return Seen(Of DetectedFSKTransmission)(TE.DetectedSignals).Where(Function(x) TypeOf x.Data Is FSKCallerIDData AndAlso x.Data.Problems.Count = 0).ToList()
-    End Function
-
-    <Fact>
-    Public Sub FrequencySweepStepsToneAFromStartToStop()
-        WithBoth(
-            Sub(CO, TE)
-                ' Sweeps.LinearFrequencySweep: 100 Hz to 1100 Hz in 6 points, 150 ms at each.
-                Dim Gen = CO.ToneA, Meter As ISignalMeter = CO.Meter
-                Dim StartF = Frequency.InHz(100), StopF = Frequency.InHz(1100), Points = 6
-                Dim Heard As New List(Of Double)
-                Assert.False(Gen.IsReserved)
-                Dim StepF = (StopF - StartF) / (Points - 1)
-                Gen.Generate(New Tone(SignalLevel.InVrms(1), StartF), Phase.InDegrees(0))
-                For i = 0 To Points - 1
-                    Threading.Thread.Sleep(150)
-                    Dim Level As SignalLevel = Nothing, Freq As Frequency = Nothing
-                    Meter.GetMeasurements(Level, Freq)
-                    Assert.Equal(1.0, Level.ToVrms.Value, 2)
-                    Heard.Add(TE.Meter.Frequency.Value)
-                    If i = Points - 1 Then Exit For
-                    Gen.Frequency += StepF
-                Next
-                Gen.StopGenerator()
-                Assert.Equal({100.0, 300.0, 500.0, 700.0, 900.0, 1100.0}, Heard)
-                Assert.False(Gen.IsActive)
-            End Sub)
-    End Sub
-
-    <Fact>
-    Public Sub CallerIDAfterRingComesInTheSilenceAfterTheBurst()
-        WithBoth(
-            Sub(CO, TE)
-                ' COExamples.SendCallerIDAfterRing
-                Dim r As New RingingBurst(SignalLevel.InVrms(60), Frequency.InHz(22), DCVoltage.InVolts(48), TimeInterval.InSeconds(1))
-                Dim d As FSKCallerIDData = TIA.CallSetupMessage(New CallerIDDateTime(12, 15, 9, 0), "Example Caller", "5550100123")
-                Dim p = FSKPhysicalSettings.GetDefaults(CallerIDStandardBody.TIA_Telecordia, SignalLevel.IndBV(-8), UnitlessQuantity.IndB(-2))
-                Dim t As New FSKCallerIDTransmission(d, 100, 140, 1, 3, p)
-                Dim generateAt = CO.Time.Now() + TimeInterval.InMilliseconds(500)
-                CO.RingGenerator.Generate(r, generateAt)
-                CO.FSKGenerator.Generate(t, generateAt + r.Duration + TimeInterval.InMilliseconds(200))
-                Assert.NotNull(CO.Wait.Until(ActionType.FSK_Generator_Finished, TimeInterval.InSeconds(5)))
-
-                Assert.True(Within(1, Function() CallerIDs(TE).Count = 1))
-                Dim Ring = Seen(Of DetectedRingingBurst)(TE.DetectedSignals).Single
-                Dim CID = CallerIDs(TE).Single
-                Assert.InRange(Ring.Duration.ValueInMilliseconds, 950, 1050)
-                Assert.InRange((CID.Time - (Ring.Time + Ring.Duration)).ValueInMilliseconds, 150, 250)
-                Dim Data = DirectCast(CID.Data, FSKCallerIDData)
-                Assert.Equal("Example Caller", Data.CallingName)
-                Assert.Equal("5550100123", Data.CallingNumber)
-            End Sub)
-    End Sub
-
-    <Fact>
-    Public Sub CASThenCallerIDComeFiftyMillisecondsApart()
-        WithBoth(
-            Sub(CO, TE)
-                ' COExamples.Send_CAS_CallerID
-                Dim cas As New CAS(SignalLevel.IndBm(-5), TimeInterval.InMilliseconds(80))
-                Dim p = FSKPhysicalSettings.GetDefaults(CallerIDStandardBody.TIA_Telecordia, SignalLevel.IndBV(-8), UnitlessQuantity.IndB(-2))
-                Dim d As FSKData = ETSI.CallSetupMessage(CallerIDDateTime.Now(), "John Doe", "5551234")
-                Dim t As New FSKCallerIDTransmission(d, 100, 140, 1, 3, p)
-                CO.FSKGenerator.Configure(t)
-                Dim [when] = CO.Time.Now() + TimeInterval.InMilliseconds(500)
-                CO.MFGenerator.Generate(cas, [when])
-                CO.FSKGenerator.Generate([when] + cas.Duration + TimeInterval.InMilliseconds(50))
-                Assert.NotNull(CO.Wait.Until(ActionType.FSK_Generator_Finished, TimeInterval.InSeconds(5)))
-
-                Assert.True(Within(1, Function() CallerIDs(TE).Count = 1))
-                Dim Alert = Seen(Of DetectedCAS)(TE.DetectedSignals).Single
-                Dim CID = CallerIDs(TE).Single
-                Assert.InRange(Alert.Duration.ValueInMilliseconds, 60, 100)
-                Assert.InRange((CID.Time - (Alert.Time + Alert.Duration)).ValueInMilliseconds, 20, 80)
-                Assert.Equal("John Doe", DirectCast(CID.Data, FSKCallerIDData).CallingName)
-                Assert.Equal("5551234", DirectCast(CID.Data, FSKCallerIDData).CallingNumber)
-            End Sub)
-    End Sub
-
-    <Fact>
-    Public Sub CallerIDWithABadChecksumIsNotTakenForCallerID()
-        WithBoth(
-            Sub(CO, TE)
-                ' COExamples.Send_CallerID_With_Bad_Checksum
-                Dim p = FSKPhysicalSettings.GetDefaults(CallerIDStandardBody.TIA_Telecordia, SignalLevel.IndBV(-8), UnitlessQuantity.IndB(-2))
-                Dim d As FSKData = TIA.CallSetupMessage(CallerIDDateTime.Now(), TIA.ReasonForAbsence.Out_Of_Area, "5551234")
-                Dim b As Byte = d.GetByte(d.ByteCount - 1)
-                b = CByte((b - 1) And 255)
-                d.SetByte(d.ByteCount - 1, b)
-                Dim TX As New FSKCallerIDTransmission(d, 0, 140, 2, 3, p)
-                CO.FSKGenerator.Generate(TX)
-                Assert.NotNull(CO.Wait.Until(ActionType.FSK_Generator_Finished, TimeInterval.InSeconds(5)))
-
-                Assert.True(Within(1, Function() Seen(Of DetectedFSKTransmission)(TE.DetectedSignals).Count = 1))
-                Assert.Empty(CallerIDs(TE))
-                Assert.Contains("checksum", Seen(Of DetectedFSKTransmission)(TE.DetectedSignals).Single.Data.Problems.Single.ToString)
-            End Sub)
-    End Sub
-
-    ''' <summary>COExamples.ElongateStopBits: ten extra stop bits after bytes 0, 8, 16...</summary>
-    Private Shared Sub ElongateStopBits(TX As FSKCallerIDTransmission)
-        Dim b As BitPattern = TX.BitPattern
-        b.Clear()
-        b.AddAlternatingBits(100, False)
-        b.AddSetBits(TX.MarkBits)
-        For i = 0 To TX.Message.ByteCount - 1
-            b.AddClearedBits(1)
-            b.AddByte_LSBFirst(TX.Message.GetByte(i))
-            b.AddSetBits(1)
-            If i Mod 8 = 0 Then b.AddSetBits(10)
-        Next
-        b.AddSetBits(TX.MarkOutBits)
-    End Sub
-
-    <Fact>
-    Public Sub CallerIDWithStopBitStuffingIsSentAsEncodedAndStillDecoded()
-        WithBoth(
-            Sub(CO, TE)
-                ' COExamples.Send_CallerID_With_Stopbit_Stuffing
-                Dim d As FSKData = TIA.CallSetupMessage(CallerIDDateTime.Now(), TIA.ReasonForAbsence.Out_Of_Area, "5551234")
-                Dim TX As New FSKCallerIDTransmission(d, 0, 100, 1, 2, FSKPhysicalSettings.GetDefaults(), AddressOf ElongateStopBits)
-                Dim Plain As New FSKCallerIDTransmission(d, 0, 100, 1, 2, FSKPhysicalSettings.GetDefaults())
-                CO.FSKGenerator.Generate(TX)
-                Assert.NotNull(CO.Wait.Until(ActionType.FSK_Generator_Finished, TimeInterval.InSeconds(5)))
-
-                Assert.True(Within(1, Function() CallerIDs(TE).Count = 1))
-                Dim CID = CallerIDs(TE).Single
-                Assert.Equal("5551234", DirectCast(CID.Data, FSKCallerIDData).CallingNumber)
-                ' The extra alternating and stop bits make it longer than the default framing.
-                Assert.InRange(CID.Duration.ValueInMilliseconds, TX.Duration.ValueInMilliseconds - 20, TX.Duration.ValueInMilliseconds + 20)
-                Assert.True(TX.Duration.ValueInMilliseconds > Plain.Duration.ValueInMilliseconds + 100)
-            End Sub)
-    End Sub
-
-    <Fact>
-    Public Sub CallerIDWithNoiseIsCoveredByTheNoiseAndStillDecoded()
-        WithBoth(
-            Sub(CO, TE)
-                ' COExamples.Send_CallerID_With_Noise
-                Dim p As New FSKPhysicalSettings(Frequency.InHz(1204), Frequency.InHz(2104), SignalLevel.IndBm(-6), UnitlessQuantity.IndB(2), Frequency.InHz(1200))
-                Dim d As FSKCallerIDData = TIA.MDMF_VMWI_Message(True)
-                Dim t As New FSKCallerIDTransmission(d, 0, 100, 1, 4, p)
-                Dim [when] = CO.Time.Now() + TimeInterval.InSeconds(1)
-                CO.FSKGenerator.Generate(t, [when])
-                CO.NoiseGenerator.Generate(SignalLevel.IndBm(-30), [when] - TimeInterval.InMilliseconds(100))
-                CO.NoiseGenerator.StopGenerator([when] + t.Duration + TimeInterval.InMilliseconds(100))
-
-                ' What the AI-5620 measures on the line, in ms from the FSK start on the AI-7280's clock.
-                Dim Heard As New List(Of Tuple(Of Double, Double))
-                Dim Start = 0.0, [End] = t.Duration.ValueInMilliseconds
-                Do
-                    Dim Now_ = (CO.Time.Now() - [when]).ValueInMilliseconds
-                    Heard.Add(Tuple.Create(Now_, TE.Meter.UnFilteredLevel.ToVrms.Value))
-                    If Now_ > [End] + 300 Then Exit Do
-                    Threading.Thread.Sleep(5)
-                Loop
-                Dim Noise = SignalLevel.IndBm(-30).ToVrms.Value
-                Dim LevelsIn = Function(FromMs As Double, ToMs As Double) Heard.Where(Function(h) h.Item1 >= FromMs AndAlso h.Item1 <= ToMs).Select(Function(h) h.Item2).ToList()
-                Assert.All(LevelsIn(Start - 400, Start - 130), Sub(x) Assert.True(x < Noise / 10))
-                Assert.All(LevelsIn(Start - 80, Start - 20), Sub(x) Assert.Equal(Noise, x, 3))
-                Assert.All(LevelsIn([End] + 20, [End] + 80), Sub(x) Assert.Equal(Noise, x, 3))
-                Assert.All(LevelsIn([End] + 130, [End] + 300), Sub(x) Assert.True(x < Noise / 10))
-                ' The AI-7280 reports the scheduled stop once its clock has passed it.
-                Dim Stopped = CO.Wait.Until(ActionType.Noise_Generator_Stopped, TimeInterval.InSeconds(3))
-                Assert.InRange((Stopped - [when]).ValueInMilliseconds, [End] + 95, [End] + 105)
-                Assert.False(CO.NoiseGenerator.IsActive)
-
-                Assert.True(Within(1, Function() CallerIDs(TE).Count = 1))
-                Assert.Equal(d.GetBytes(), DirectCast(CallerIDs(TE).Single.Data, FSKData).GetBytes())
             End Sub)
     End Sub
 

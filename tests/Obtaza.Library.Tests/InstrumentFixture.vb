@@ -42,9 +42,9 @@ Public Module Instrument
         Return Condition()
     End Function
 
-    ''' <summary>The signals of one type a unit has detected so far, in time order.</summary>
+    ''' <summary>The signals of one type a unit has detected so far, by index: enumerating fails if one comes in.</summary>
     Public Function Seen(Of T)(List As DetectedSignalList) As List(Of T)
-        Return List.Cast(Of IDetectedSignal).OfType(Of T).ToList()
+        Return Enumerable.Range(0, List.Count).Select(Function(i) List.Item(i)).OfType(Of T).ToList()
     End Function
 
 End Module

@@ -15,7 +15,7 @@ namespace Obtaza.Tests
     public class COSimulationTests
     {
         /// <summary>Polls every 20 ms until the condition holds or the time runs out.</summary>
-        static bool Within(double Seconds, Func<bool> Condition)
+        internal static bool Within(double Seconds, Func<bool> Condition)
         {
             var sw = Stopwatch.StartNew();
             while (!Condition() && sw.Elapsed.TotalSeconds < Seconds)

@@ -4,6 +4,7 @@ using System.Linq;
 using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
+using Obtaza.Controls;
 using Xunit;
 
 namespace Obtaza.Tests
@@ -72,6 +73,53 @@ namespace Obtaza.Tests
             Form.Show();
             Application.DoEvents();
             return Form;
+        }
+
+        /// <summary>
+        /// Shows the form, connects the page on the given main tab by its default serial, opens its
+        /// sub-tab and runs the test; then resets the unit from the General sub-tab and disconnects.
+        /// </summary>
+        internal static void OnConnectedPage(int Tab, string SubTab, Action<DeviceCtrl> Test)
+        {
+            OnUIThread(() =>
+            {
+                using (var Form = ShowForm())
+                {
+                    var Tabs = Find<TabControl>(Form, "tabMain");
+                    Tabs.SelectedIndex = Tab;
+                    Application.DoEvents();
+                    var Page = (DeviceCtrl)Tabs.SelectedTab.Controls[0];
+                    ((RadioButton)Page.Controls["rb_ConnectToSerial"]).Checked = true;
+                    Assert.Empty(Click((Button)Page.Controls["btn_Connect"]));
+                    var SubTabs = (TabControl)Page.Controls["tab_Main"];
+                    try
+                    {
+                        SubTabs.SelectedTab = Find<TabPage>(Page, SubTab);
+                        Application.DoEvents();
+                        Test(Page);
+                    }
+                    finally
+                    {
+                        SubTabs.SelectedTab = Find<TabPage>(Page, "tab_General");
+                        Application.DoEvents();
+                        Click(Find<Button>(Find<General>(Page, "GenCtrl"), "btn_ResetToDefaults"));
+                        Click((Button)Page.Controls["btn_Disconnect"]);
+                    }
+                }
+            });
+        }
+
+        /// <summary>Lets the form run until the label shows the text, for at most 2 s.</summary>
+        internal static void AssertShows(Control Parent, string Name, string Text)
+        {
+            var Label = Find<Label>(Parent, Name);
+            var sw = System.Diagnostics.Stopwatch.StartNew();
+            while (Label.Text != Text && sw.ElapsedMilliseconds < 2000)
+            {
+                Application.DoEvents();
+                Thread.Sleep(20);
+            }
+            Assert.Equal(Text, Label.Text);
         }
 
         [Fact]
