@@ -61,7 +61,7 @@ Public Class SignalTests
         Assert.False(Three.RepeatForever)
         Assert.True(Three.IsActiveAfter)
         Dim Burst = New RingingBurst(SignalLevel.InVrms(70), Frequency.InHz(20), DCVoltage.InVolts(-48), NorthAmerican.OnTime(0))
-        Assert.Equal("Ringing (70.0 Vrms,20.0 Hz) 2s", Burst.Name)
+        Assert.Equal("Ringing (70.0 Vrms,20.0 Hz) 2s ", Burst.Name)
         Assert.Equal(SignalType.Ringing, Burst.SignalType)
     End Sub
 

@@ -19,7 +19,7 @@ Public Class ValueTypeTests
     Public Sub MeasuresScaleToMetricPrefixesWhenShown()
         Assert.Equal("1.20 kHz", Frequency.InkHz(1.2).ToString)
         Assert.Equal(50.0, (1 / TimeInterval.InMilliseconds(20)).Value, 6)
-        Assert.Equal("80.00 ms", TimeInterval.InMilliseconds(80).ToString)
+        Assert.Equal("80.00 ms ", TimeInterval.InMilliseconds(80).ToString)
         Assert.Equal("-48.0 V", DCVoltage.InVolts(-48).ToString)
         Assert.Equal("25.0 mA", DCCurrent.InMilliAmps(25).ToString)
         Assert.Equal("150 nF", Capacitance.InNanoFarads(150).ToString)

@@ -64,7 +64,7 @@ Public Class aiListColourScheme
         End Set
     End Property
 
-    Property [Expander](ByVal State As DisplayState) As DisplayColour
+    Property [Expander](Optional ByVal State As DisplayState = DisplayState.Normal) As DisplayColour
         Get
             Return _Expander(State)
         End Get
@@ -73,7 +73,7 @@ Public Class aiListColourScheme
             Change()
         End Set
     End Property
-    Property [ExpanderBorder](ByVal State As DisplayState) As DisplayColour
+    Property [ExpanderBorder](Optional ByVal State As DisplayState = DisplayState.Normal) As DisplayColour
         Get
             Return _ExpanderBorder(State)
         End Get
@@ -82,7 +82,7 @@ Public Class aiListColourScheme
             Change()
         End Set
     End Property
-    Property [CheckMark](ByVal State As DisplayState) As DisplayColour
+    Property [CheckMark](Optional ByVal State As DisplayState = DisplayState.Normal) As DisplayColour
         Get
             Return _CheckMark(State)
         End Get
@@ -91,7 +91,7 @@ Public Class aiListColourScheme
             Change()
         End Set
     End Property
-    Property [CheckMarkBackground](ByVal State As DisplayState) As DisplayColour
+    Property [CheckMarkBackground](Optional ByVal State As DisplayState = DisplayState.Normal) As DisplayColour
         Get
             Return _CheckMarkBackground(State)
         End Get

@@ -36,7 +36,7 @@ Public Class aiReportListColourScheme
     Private _BackgroundOdd() As DisplayColour = New DisplayColour(aiControlsNet.ColourScheme.RequiredStateColours) {}
 
 
-    Property [BackgroundOdd](ByVal State As DisplayState) As DisplayColour
+    Property [BackgroundOdd](Optional ByVal State As DisplayState = DisplayState.Normal) As DisplayColour
         Get
             Return _BackgroundOdd(State)
         End Get

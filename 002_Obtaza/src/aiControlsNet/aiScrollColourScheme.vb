@@ -51,7 +51,7 @@ Public Class aiScrollColourScheme
             Change()
         End Set
     End Property
-    Public Property [TrackBorder](ByVal State As DisplayState) As DisplayColour
+    Public Property [TrackBorder](Optional ByVal State As DisplayState = DisplayState.Normal) As DisplayColour
         Get
             Return _TrackBorder(State)
         End Get

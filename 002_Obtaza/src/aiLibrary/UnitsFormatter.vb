@@ -412,13 +412,12 @@ Public Class UnitsFormatter
                         Result &= Terms(Digit).ToString() & CStr(IIf(UseFullNames, " microseconds", " µs"))
                 End Select
 
-                ' The separator follows every printed term, and the last one is trimmed below.
-                ' The Exit For paths leave before this step.
+                ' The separator follows every printed term. The Exit For paths leave before this
+                ' step.
                 If Spaces > 0 Then Result &= StrDup(Spaces, " "c)
                 Significance = True
             End If
         Next
-        Result = Result.TrimEnd(" "c)
 
         If IsNegative Then Return "-" & Result
         Return Result

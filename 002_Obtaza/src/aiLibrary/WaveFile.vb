@@ -351,7 +351,8 @@ Public Class WaveFile
             If (RIFFLength - 8) > f.Length Then Throw New InvalidMediaException("File " & f.Name & " is not a valid WAV file. RIFF length " & RIFFLength & " is larger than the length of the file")
 
             Dim WaveChunks As New List(Of WaveChunk)
-            ' The loop stops at whichever of RIFFLength and the file length comes first. If fewer
+            ' The loop stops at whichever of the RIFF chunk's end (RIFFLength + 8, as RIFFLength
+            ' leaves out its own ID and length fields) and the file length comes first. If fewer
             ' than 8 bytes are left, WaveChunk.Parse throws.
             Do While Offset < RIFFLength + 8 AndAlso Offset < f.Length
                 Dim NextChunk As WaveChunk = WaveChunk.Parse(f, Offset)

@@ -155,15 +155,9 @@ Namespace cyneLin
             Next
 
             ' Active and the pattern flag are set only by the Started notification, which can arrive
-            ' before StartPattern returns; a pattern the device refuses leaves the state as it was.
-            Dim Before = _State
+            ' before StartPattern returns.
             _State = SignalGeneratorState.Pending_Transmission
-            Try
-                _SignalApp.StartPattern(Mask, Pattern, AtTime)
-            Catch
-                _State = Before
-                Throw
-            End Try
+            _SignalApp.StartPattern(Mask, Pattern, AtTime)
         End Sub
 
         Private Sub Generate(ByVal Tones() As ToneGenerator, ByVal Pattern As ISignalPattern)

@@ -30,8 +30,8 @@ Namespace cyneLin
         '
         Friend Enum SpecialFunction
             ''' <summary>
-            ''' Each value is a single bit, so a generator can carry several roles, each tested with
-            ''' And.
+            ''' Each role is a single bit, so a generator can carry several roles, each tested with
+            ''' And; DTMF_Gen_Unused is two of them together.
             ''' </summary>
             None = 0
             AM_Carrier = 1
