@@ -1,6 +1,4 @@
 using System;
-using System.Diagnostics;
-using System.Threading;
 using System.Windows.Forms;
 using Obtaza.cyneLin;
 using Xunit;
@@ -14,15 +12,6 @@ namespace Obtaza.Tests
     [Collection("Instrument")]
     public class COSimulationTests
     {
-        /// <summary>Polls every 20 ms until the condition holds or the time runs out.</summary>
-        internal static bool Within(double Seconds, Func<bool> Condition)
-        {
-            var sw = Stopwatch.StartNew();
-            while (!Condition() && sw.Elapsed.TotalSeconds < Seconds)
-                Thread.Sleep(20);
-            return Condition();
-        }
-
         [Fact]
         public void DialToneOffHookStopsAtTheFirstDigitAndStopFreesTheAI7280()
         {
@@ -40,11 +29,11 @@ namespace Obtaza.Tests
                     {
                         // Dial tone: 350 and 440 Hz at -13 dBm each, -10 dBm together.
                         TE.TelInt.GoOffHook();
-                        Assert.True(Within(3, () => Math.Abs(TE.Meter.UnFilteredLevel.TodBm().Value + 10) < 0.5), "dial tone on the line");
+                        Assert.True(DemoFormTests.Within(3, () => Math.Abs(TE.Meter.UnFilteredLevel.TodBm().Value + 10) < 0.5), "dial tone on the line");
                         Assert.Contains(TE.Meter.Frequency.Value, new[] { 350.0, 440.0 });
 
                         TE.MFGenerator.Generate(new DTMFDigit('5', SignalLevel.IndBV(-10), TimeInterval.InMilliseconds(150)));
-                        Assert.True(Within(3, () => TE.Meter.UnFilteredLevel.ToVrms().Value == 0), "dial tone stopped");
+                        Assert.True(DemoFormTests.Within(3, () => TE.Meter.UnFilteredLevel.ToVrms().Value == 0), "dial tone stopped");
                         TE.TelInt.GoOnHook();
                     }
                     finally

@@ -109,16 +109,20 @@ namespace Obtaza.Tests
             });
         }
 
+        /// <summary>Polls every 20 ms until the condition holds or the time runs out.</summary>
+        internal static bool Within(double Seconds, Func<bool> Condition)
+        {
+            var sw = System.Diagnostics.Stopwatch.StartNew();
+            while (!Condition() && sw.Elapsed.TotalSeconds < Seconds)
+                Thread.Sleep(20);
+            return Condition();
+        }
+
         /// <summary>Lets the form run until the label shows the text, for at most 2 s.</summary>
         internal static void AssertShows(Control Parent, string Name, string Text)
         {
             var Label = Find<Label>(Parent, Name);
-            var sw = System.Diagnostics.Stopwatch.StartNew();
-            while (Label.Text != Text && sw.ElapsedMilliseconds < 2000)
-            {
-                Application.DoEvents();
-                Thread.Sleep(20);
-            }
+            Within(2, () => { Application.DoEvents(); return Label.Text == Text; });
             Assert.Equal(Text, Label.Text);
         }
 

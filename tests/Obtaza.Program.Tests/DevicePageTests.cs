@@ -7,7 +7,6 @@ using System.Windows.Forms;
 using Obtaza.Controls;
 using Obtaza.cyneLin;
 using Xunit;
-using static Obtaza.Tests.COSimulationTests;
 using static Obtaza.Tests.DemoFormTests;
 
 namespace Obtaza.Tests
