@@ -90,8 +90,12 @@ namespace Obtaza.Tests
                 {
                     while (Volatile.Read(ref Sweeping))
                     {
-                        if (TE.Meter.UnFilteredLevel.ToVrms().Value > 0)
-                            Heard.Add(TE.Meter.Frequency.Value);
+                        // Level and frequency from one exchange, so the sweep's stop can't come between them.
+                        SignalLevel Level = null, Filtered = null, Notch = null;
+                        Frequency Freq = null;
+                        TE.Meter.GetMeasurements(ref Level, ref Filtered, ref Freq, ref Notch);
+                        if (Level.ToVrms().Value > 0)
+                            Heard.Add(Freq.Value);
                         Thread.Sleep(20);
                     }
                 });
