@@ -389,12 +389,23 @@ namespace Obtaza.Controls
 
         private void cbo_InputAMode_SelectedIndexChanged(object sender, EventArgs e)
         {
-            if (DIO == null)
+            try
             {
-                return;
-            }
+                if (DIO == null)
+                {
+                    return;
+                }
 
-            DIO.InputAMode = (DigitalIOManager.InputAFunction)cbo_InputAMode.SelectedItem;
+                DIO.InputAMode = (DigitalIOManager.InputAFunction)cbo_InputAMode.SelectedItem;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(ex.Message);
+            }
+            finally
+            {
+                RefreshControls();
+            }
         }
 
         private void btn_ResetToDefaults_Click(object sender, EventArgs e)
