@@ -78,6 +78,29 @@ namespace Obtaza.Tests
         }
 
         [Fact]
+        public void TelephoneInterfaceShowsTheUnitsSettingsAndKeepsThem()
+        {
+            var TE = AI5620_TE_Simulator.Connect("SN140001");
+            var Complex = TE.TelInt.FixedImpedancesAvailable.Last();
+            try
+            {
+                TE.TelInt.ACImpedance = Complex;
+                TE.TelInt.RingerLoad = 2;
+            }
+            finally
+            {
+                TE.Close();
+            }
+            OnConnectedPage(0, "tabTelInt", Page =>
+            {
+                var TelInt = Find<AI5620TelInt>(Page, "TelIntCtrl");
+                Assert.True(Find<RadioButton>(TelInt, "rb_ComplexAC").Checked);
+                Assert.Equal(Complex, Find<ComboBox>(TelInt, "cbo_ACImpedance").SelectedItem);
+                Assert.Equal(2.0, Find<ComboBox>(TelInt, "cbo_REN").SelectedItem);
+            });
+        }
+
+        [Fact]
         public void FrequencySweepStepsToneAFromStartToStop()
         {
             OnExamples((Page, TE) =>

@@ -43,9 +43,9 @@ namespace Obtaza.Controls
 
             rb_ComplexAC.Click += new EventHandler(UpdateACImpedance);
             rb_ResistiveAC.Click += new EventHandler(UpdateACImpedance);
-            // Selecting an index in SetTelInt raises this event while TelInt is set, so whatever
-            // the panel then shows (the resistive radio and the "600" text by default) is written
-            // to TelInt before RefreshControls reads the settings back.
+            // Selecting an index in SetTelInt raises this event before TelInt is set, so whatever
+            // the panel then shows (the resistive radio and the "600" text by default) is not
+            // written to TelInt before RefreshControls reads the settings back.
             cbo_ACImpedance.SelectedIndexChanged += new EventHandler(UpdateACImpedance);
             txt_ACResistance.Validating += new System.ComponentModel.CancelEventHandler(txt_ACResistance_Validating);
             txt_ACResistance.KeyUp += new KeyEventHandler(txt_ACResistance_KeyUp);
@@ -61,9 +61,10 @@ namespace Obtaza.Controls
 
         public void SetTelInt(TelephoneInterface TelInt, AI5620Capabilities Capabilities)
         {
-            // Both fields are stored before the null test, so passing null unbinds the panel but
-            // leaves the old items in the AC impedance and REN lists.
-            this.TelInt = TelInt;
+            // TelInt stays null until the lists are filled, so their change handlers write nothing
+            // to the unit. Passing null unbinds the panel but leaves the old items in the AC
+            // impedance and REN lists.
+            this.TelInt = null;
             this.Capabilities = Capabilities;
             if (TelInt == null)
                 return;
@@ -84,10 +85,11 @@ namespace Obtaza.Controls
             {
                 cbo_REN.Items.Add(d);
             }
-            // This raises cbo_REN_SelectedIndexChanged, so binding a TelInt sets its ringer load
-            // to 0 before RefreshControls reads it back.
+            // This raises cbo_REN_SelectedIndexChanged before TelInt is set, so the ringer load
+            // is left as it is until RefreshControls reads it back.
             cbo_REN.SelectedIndex = 0;
 
+            this.TelInt = TelInt;
             this.RefreshControls();
         }
 
@@ -272,7 +274,7 @@ namespace Obtaza.Controls
             try
             {
                 double v;
-                if (!Double.TryParse(txt_OnHookDCR.Text, out v))
+                if (!Double.TryParse(txt_OnHookDCR.Text, out v) && !rb_MaxOnHookResistance.Checked)
                 {
                     throw new Exception("Invalid On Hook DC Resistance");
                 }
