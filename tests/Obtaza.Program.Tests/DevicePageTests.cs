@@ -101,6 +101,19 @@ namespace Obtaza.Tests
         }
 
         [Fact]
+        public void RingingResetToDefaultsShowsTheDefaults()
+        {
+            OnConnectedPage(1, "tabRinging", Page =>
+            {
+                var Ringing = Find<RingingCtrl>(Page, "RingingCtrl");
+                Find<TextBox>(Ringing, "txt_Freq").Text = "25";
+                Assert.Empty(Click(Find<Button>(Ringing, "btn_UpdateRinging")));
+                Assert.Empty(Click(Find<Button>(Ringing, "btn_ResetToDefaults")));
+                Assert.Equal(Frequency.InHz(22).Value.ToString(), Find<TextBox>(Ringing, "txt_Freq").Text);
+            });
+        }
+
+        [Fact]
         public void FrequencySweepStepsToneAFromStartToStop()
         {
             OnExamples((Page, TE) =>

@@ -188,6 +188,7 @@ namespace Obtaza.Controls
          try
          {
             Gen.ResetToDefaults();
+            RefreshControls();
          }
          catch (Exception ex)
          {
