@@ -1,6 +1,6 @@
 /*
  * Stand-in for FTDI's D2XX driver (FTD2XX.DLL) for this project.
- * Implements the FT_* entry points that 002_Obtaza/src/cyneLin/USB.vb declares, shaped for how
+ * Implements the FT_* entry points that Obtaza/cyneLin/USB.vb declares, shaped for how
  * Mono marshals those VB Declares:
  * string arguments arrive as char* buffers (VBByRefStr, len+1 bytes), handles and out-values are
  * int32, and in FT_ListDevices(BY_INDEX) the index is passed by value in the pointer slot.

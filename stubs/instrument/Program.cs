@@ -23,9 +23,9 @@ static class Program
     static int Main(string[] args)
     {
         Trace = args.Contains("--trace");
-        // The HOP tables are the ones the library embeds: 002_Obtaza/src/My/Resources.
+        // The HOP tables are the ones the library embeds: Obtaza/My/Resources.
         string dir = args.FirstOrDefault(a => !a.StartsWith("--"))
-                     ?? Path.GetFullPath(Path.Combine(SourceDir(), "../../002_Obtaza/src/My/Resources"));
+                     ?? Path.GetFullPath(Path.Combine(SourceDir(), "../../Obtaza/My/Resources"));
         if (!int.TryParse(Environment.GetEnvironmentVariable("OBTAZA_INSTRUMENT_PORT"), out int port))
         {
             Console.Error.WriteLine("set OBTAZA_INSTRUMENT_PORT to the TCP port to listen on");
