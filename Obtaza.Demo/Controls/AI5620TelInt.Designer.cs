@@ -15,7 +15,7 @@ namespace Obtaza.Controls
 
         private void InitializeComponent()
         {
-            this.lbl_ResetToDefaults = new System.Windows.Forms.Button();
+            this.btn_ResetToDefaults = new System.Windows.Forms.Button();
             this.groupBox1 = new System.Windows.Forms.GroupBox();
             this.label11 = new System.Windows.Forms.Label();
             this.txt_ACResistance = new System.Windows.Forms.TextBox();
@@ -35,7 +35,7 @@ namespace Obtaza.Controls
             this.cbo_Balance = new System.Windows.Forms.ComboBox();
             this.btn_GoOffHook = new System.Windows.Forms.Button();
             this.btn_Disconnect = new System.Windows.Forms.Button();
-            this.bnt_Connect = new System.Windows.Forms.Button();
+            this.btn_Connect = new System.Windows.Forms.Button();
             this.btn_GoOnHook = new System.Windows.Forms.Button();
             this.chk_FastSettle = new System.Windows.Forms.CheckBox();
             this.groupBox3 = new System.Windows.Forms.GroupBox();
@@ -53,15 +53,15 @@ namespace Obtaza.Controls
             this.groupBox3.SuspendLayout();
             this.SuspendLayout();
             // 
-            // lbl_ResetToDefaults
+            // btn_ResetToDefaults
             // 
-            this.lbl_ResetToDefaults.Location = new System.Drawing.Point(442, 195);
-            this.lbl_ResetToDefaults.Name = "lbl_ResetToDefaults";
-            this.lbl_ResetToDefaults.Size = new System.Drawing.Size(103, 26);
-            this.lbl_ResetToDefaults.TabIndex = 26;
-            this.lbl_ResetToDefaults.Text = "Reset To Defaults";
-            this.lbl_ResetToDefaults.UseVisualStyleBackColor = true;
-            this.lbl_ResetToDefaults.Click += new System.EventHandler(this.lbl_ResetToDefaults_Click);
+            this.btn_ResetToDefaults.Location = new System.Drawing.Point(442, 195);
+            this.btn_ResetToDefaults.Name = "btn_ResetToDefaults";
+            this.btn_ResetToDefaults.Size = new System.Drawing.Size(103, 26);
+            this.btn_ResetToDefaults.TabIndex = 26;
+            this.btn_ResetToDefaults.Text = "Reset To Defaults";
+            this.btn_ResetToDefaults.UseVisualStyleBackColor = true;
+            this.btn_ResetToDefaults.Click += new System.EventHandler(this.btn_ResetToDefaults_Click);
             // 
             // groupBox1
             // 
@@ -268,15 +268,15 @@ namespace Obtaza.Controls
             this.btn_Disconnect.UseVisualStyleBackColor = true;
             this.btn_Disconnect.Click += new System.EventHandler(this.btn_Disconnect_Click);
             // 
-            // bnt_Connect
+            // btn_Connect
             // 
-            this.bnt_Connect.Location = new System.Drawing.Point(274, 163);
-            this.bnt_Connect.Name = "bnt_Connect";
-            this.bnt_Connect.Size = new System.Drawing.Size(77, 26);
-            this.bnt_Connect.TabIndex = 23;
-            this.bnt_Connect.Text = "Connect";
-            this.bnt_Connect.UseVisualStyleBackColor = true;
-            this.bnt_Connect.Click += new System.EventHandler(this.bnt_Connect_Click);
+            this.btn_Connect.Location = new System.Drawing.Point(274, 163);
+            this.btn_Connect.Name = "btn_Connect";
+            this.btn_Connect.Size = new System.Drawing.Size(77, 26);
+            this.btn_Connect.TabIndex = 23;
+            this.btn_Connect.Text = "Connect";
+            this.btn_Connect.UseVisualStyleBackColor = true;
+            this.btn_Connect.Click += new System.EventHandler(this.btn_Connect_Click);
             // 
             // btn_GoOnHook
             // 
@@ -424,11 +424,11 @@ namespace Obtaza.Controls
             this.Controls.Add(this.btn_Flash);
             this.Controls.Add(this.groupBox3);
             this.Controls.Add(this.btn_GoOnHook);
-            this.Controls.Add(this.lbl_ResetToDefaults);
+            this.Controls.Add(this.btn_ResetToDefaults);
             this.Controls.Add(this.groupBox1);
             this.Controls.Add(this.btn_GoOffHook);
             this.Controls.Add(this.btn_Disconnect);
-            this.Controls.Add(this.bnt_Connect);
+            this.Controls.Add(this.btn_Connect);
             this.Name = "AI5620TelInt";
             this.Size = new System.Drawing.Size(555, 228);
             this.groupBox1.ResumeLayout(false);
@@ -439,7 +439,7 @@ namespace Obtaza.Controls
             this.PerformLayout();
         }
 
-        private System.Windows.Forms.Button lbl_ResetToDefaults;
+        private System.Windows.Forms.Button btn_ResetToDefaults;
         private System.Windows.Forms.GroupBox groupBox1;
         private System.Windows.Forms.Label label5;
         private System.Windows.Forms.Label label4;
@@ -447,7 +447,7 @@ namespace Obtaza.Controls
         private System.Windows.Forms.ComboBox cbo_Balance;
         private System.Windows.Forms.Button btn_GoOffHook;
         private System.Windows.Forms.Button btn_Disconnect;
-        private System.Windows.Forms.Button bnt_Connect;
+        private System.Windows.Forms.Button btn_Connect;
         private System.Windows.Forms.Button btn_GoOnHook;
         private System.Windows.Forms.CheckBox chk_FastSettle;
         private System.Windows.Forms.Label label2;

@@ -322,7 +322,7 @@ namespace Obtaza.Controls
         /// With no TelInt bound, this call fails and the message box shows the exception text; the
         /// other action buttons behave the same.
         /// </summary>
-        private void bnt_Connect_Click(object sender, EventArgs e)
+        private void btn_Connect_Click(object sender, EventArgs e)
         {
             try 
             { 
@@ -384,7 +384,7 @@ namespace Obtaza.Controls
             }
         }
 
-        private void lbl_ResetToDefaults_Click(object sender, EventArgs e)
+        private void btn_ResetToDefaults_Click(object sender, EventArgs e)
         {
             try
             {

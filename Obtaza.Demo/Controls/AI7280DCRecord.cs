@@ -15,7 +15,7 @@ namespace Obtaza.Controls
     {
         private System.ComponentModel.IContainer components;
         private GroupBox gb_Recorder;
-        private Button btn_DownloadAC;
+        private Button btn_DownloadDC;
         private Label label11;
         private Label label15;
         private TextBox txt_SampleCount;
@@ -52,7 +52,7 @@ namespace Obtaza.Controls
             this.components = new System.ComponentModel.Container();
             this.gb_Recorder = new System.Windows.Forms.GroupBox();
             this.lbl_Status = new System.Windows.Forms.Label();
-            this.btn_DownloadAC = new System.Windows.Forms.Button();
+            this.btn_DownloadDC = new System.Windows.Forms.Button();
             this.label11 = new System.Windows.Forms.Label();
             this.label15 = new System.Windows.Forms.Label();
             this.txt_SampleCount = new System.Windows.Forms.TextBox();
@@ -68,7 +68,7 @@ namespace Obtaza.Controls
             // gb_Recorder
             // 
             this.gb_Recorder.Controls.Add(this.lbl_Status);
-            this.gb_Recorder.Controls.Add(this.btn_DownloadAC);
+            this.gb_Recorder.Controls.Add(this.btn_DownloadDC);
             this.gb_Recorder.Controls.Add(this.label11);
             this.gb_Recorder.Controls.Add(this.label15);
             this.gb_Recorder.Controls.Add(this.txt_SampleCount);
@@ -96,15 +96,15 @@ namespace Obtaza.Controls
             this.lbl_Status.Text = "Idle";
             this.lbl_Status.TextAlign = System.Drawing.ContentAlignment.MiddleLeft;
             // 
-            // btn_DownloadAC
+            // btn_DownloadDC
             // 
-            this.btn_DownloadAC.Location = new System.Drawing.Point(107, 85);
-            this.btn_DownloadAC.Name = "btn_DownloadAC";
-            this.btn_DownloadAC.Size = new System.Drawing.Size(83, 24);
-            this.btn_DownloadAC.TabIndex = 21;
-            this.btn_DownloadAC.Text = "Download";
-            this.btn_DownloadAC.UseVisualStyleBackColor = true;
-            this.btn_DownloadAC.Click += new System.EventHandler(this.btn_DownloadAC_Click);
+            this.btn_DownloadDC.Location = new System.Drawing.Point(107, 85);
+            this.btn_DownloadDC.Name = "btn_DownloadDC";
+            this.btn_DownloadDC.Size = new System.Drawing.Size(83, 24);
+            this.btn_DownloadDC.TabIndex = 21;
+            this.btn_DownloadDC.Text = "Download";
+            this.btn_DownloadDC.UseVisualStyleBackColor = true;
+            this.btn_DownloadDC.Click += new System.EventHandler(this.btn_DownloadDC_Click);
             // 
             // label11
             // 
@@ -329,7 +329,7 @@ namespace Obtaza.Controls
 			}
 		}
 
-		private void btn_DownloadAC_Click(object sender, EventArgs e)
+		private void btn_DownloadDC_Click(object sender, EventArgs e)
 		{
 			try
 			{

@@ -30,7 +30,7 @@ namespace Obtaza.Controls
         {
             this.txt_ConnectSerial = new System.Windows.Forms.TextBox();
             this.rb_ConnectToSerial = new System.Windows.Forms.RadioButton();
-            this.rb_ConnectToAnthing = new System.Windows.Forms.RadioButton();
+            this.rb_ConnectToAnything = new System.Windows.Forms.RadioButton();
             this.btn_Disconnect = new System.Windows.Forms.Button();
             this.btn_Connect = new System.Windows.Forms.Button();
             this.tab_General = new System.Windows.Forms.TabPage();
@@ -64,17 +64,17 @@ namespace Obtaza.Controls
             this.rb_ConnectToSerial.Text = "serial#";
             this.rb_ConnectToSerial.UseVisualStyleBackColor = true;
             // 
-            // rb_ConnectToAnthing
+            // rb_ConnectToAnything
             // 
-            this.rb_ConnectToAnthing.AutoSize = true;
-            this.rb_ConnectToAnthing.Checked = true;
-            this.rb_ConnectToAnthing.Location = new System.Drawing.Point(24, 41);
-            this.rb_ConnectToAnthing.Name = "rb_ConnectToAnthing";
-            this.rb_ConnectToAnthing.Size = new System.Drawing.Size(119, 17);
-            this.rb_ConnectToAnthing.TabIndex = 12;
-            this.rb_ConnectToAnthing.TabStop = true;
-            this.rb_ConnectToAnthing.Text = "to any available unit";
-            this.rb_ConnectToAnthing.UseVisualStyleBackColor = true;
+            this.rb_ConnectToAnything.AutoSize = true;
+            this.rb_ConnectToAnything.Checked = true;
+            this.rb_ConnectToAnything.Location = new System.Drawing.Point(24, 41);
+            this.rb_ConnectToAnything.Name = "rb_ConnectToAnything";
+            this.rb_ConnectToAnything.Size = new System.Drawing.Size(119, 17);
+            this.rb_ConnectToAnything.TabIndex = 12;
+            this.rb_ConnectToAnything.TabStop = true;
+            this.rb_ConnectToAnything.Text = "to any available unit";
+            this.rb_ConnectToAnything.UseVisualStyleBackColor = true;
             // 
             // btn_Disconnect
             // 
@@ -193,7 +193,7 @@ namespace Obtaza.Controls
             this.Controls.Add(this.gb_Status);
             this.Controls.Add(this.txt_ConnectSerial);
             this.Controls.Add(this.rb_ConnectToSerial);
-            this.Controls.Add(this.rb_ConnectToAnthing);
+            this.Controls.Add(this.rb_ConnectToAnything);
             this.Controls.Add(this.tab_Main);
             this.Controls.Add(this.btn_Disconnect);
             this.Controls.Add(this.btn_Connect);
@@ -212,7 +212,7 @@ namespace Obtaza.Controls
         #endregion
 
         private System.Windows.Forms.RadioButton rb_ConnectToSerial;
-        private System.Windows.Forms.RadioButton rb_ConnectToAnthing;
+        private System.Windows.Forms.RadioButton rb_ConnectToAnything;
         private System.Windows.Forms.Button btn_Disconnect;
         private System.Windows.Forms.Button btn_Connect;
         private General GenCtrl;

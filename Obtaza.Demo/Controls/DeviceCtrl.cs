@@ -61,7 +61,7 @@ namespace Obtaza.Controls
                 btn_Disconnect.Enabled = false;
                 tab_Main.Enabled = false;
 
-                if (rb_ConnectToAnthing.Checked)
+                if (rb_ConnectToAnything.Checked)
                     Connect(null);
                 else if (rb_ConnectToSerial.Checked)
                     Connect(txt_ConnectSerial.Text);

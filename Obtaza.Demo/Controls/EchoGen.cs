@@ -286,7 +286,7 @@ namespace Obtaza.Controls
 			this.Controls.Add(this.lbl_Delay);
 			this.Name = "EchoCtrl";
 			this.Size = new System.Drawing.Size(423, 257);
-			this.Load += new System.EventHandler(this.AMCtrl_Load);
+			this.Load += new System.EventHandler(this.EchoGen_Load);
 			this.ResumeLayout(false);
 			this.PerformLayout();
 
@@ -321,7 +321,7 @@ namespace Obtaza.Controls
 			base.Dispose( disposing );
 		}
 
-		private void AMCtrl_Load(object sender, EventArgs e)
+		private void EchoGen_Load(object sender, EventArgs e)
 		{
 
 		}

@@ -168,7 +168,7 @@ namespace Obtaza.Controls
 
         #region Generator commands
 
-        private void btn_GenerateFinite_Click(object sender, EventArgs e)
+        private void btn_Generate_Click(object sender, EventArgs e)
         {
             try
             {
@@ -263,7 +263,7 @@ namespace Obtaza.Controls
             this.label3 = new System.Windows.Forms.Label();
             this.txt_Interval = new System.Windows.Forms.TextBox();
             this.label4 = new System.Windows.Forms.Label();
-            this.btn_GenerateFinite = new System.Windows.Forms.Button();
+            this.btn_Generate = new System.Windows.Forms.Button();
             this.label2 = new System.Windows.Forms.Label();
             this.txt_Duration = new System.Windows.Forms.TextBox();
             this.timer_Update = new System.Windows.Forms.Timer(this.components);
@@ -310,7 +310,7 @@ namespace Obtaza.Controls
             this.gb_Generator.Controls.Add(this.label3);
             this.gb_Generator.Controls.Add(this.txt_Interval);
             this.gb_Generator.Controls.Add(this.label4);
-            this.gb_Generator.Controls.Add(this.btn_GenerateFinite);
+            this.gb_Generator.Controls.Add(this.btn_Generate);
             this.gb_Generator.Controls.Add(this.label2);
             this.gb_Generator.Controls.Add(this.txt_Duration);
             this.gb_Generator.Controls.Add(this.level_Pulse);
@@ -411,15 +411,15 @@ namespace Obtaza.Controls
             this.label4.TabIndex = 39;
             this.label4.Text = "Interval";
             // 
-            // btn_GenerateFinite
+            // btn_Generate
             // 
-            this.btn_GenerateFinite.Location = new System.Drawing.Point(204, 17);
-            this.btn_GenerateFinite.Name = "btn_GenerateFinite";
-            this.btn_GenerateFinite.Size = new System.Drawing.Size(90, 23);
-            this.btn_GenerateFinite.TabIndex = 38;
-            this.btn_GenerateFinite.Text = "Generate";
-            this.btn_GenerateFinite.UseVisualStyleBackColor = true;
-            this.btn_GenerateFinite.Click += new System.EventHandler(this.btn_GenerateFinite_Click);
+            this.btn_Generate.Location = new System.Drawing.Point(204, 17);
+            this.btn_Generate.Name = "btn_Generate";
+            this.btn_Generate.Size = new System.Drawing.Size(90, 23);
+            this.btn_Generate.TabIndex = 38;
+            this.btn_Generate.Text = "Generate";
+            this.btn_Generate.UseVisualStyleBackColor = true;
+            this.btn_Generate.Click += new System.EventHandler(this.btn_Generate_Click);
             // 
             // label2
             // 
@@ -488,7 +488,7 @@ namespace Obtaza.Controls
         private System.Windows.Forms.Label label3;
         private System.Windows.Forms.TextBox txt_Interval;
         private System.Windows.Forms.Label label4;
-        private System.Windows.Forms.Button btn_GenerateFinite;
+        private System.Windows.Forms.Button btn_Generate;
         private System.Windows.Forms.RadioButton rb_Infinite;
         private System.Windows.Forms.RadioButton rb_Finite;
         private System.Windows.Forms.Label label5;

@@ -132,9 +132,9 @@ namespace Obtaza.Controls
          try
          {
             // The cast gives null for the "None" string entry.
-            ISignalPattern Ringing = cbo_RingingPatterns.SelectedItem as ISignalPattern;
-            if (Ringing != null)
-               Gen.Generate(GetUserRingingSettings(), Ringing);
+            ISignalPattern Pattern = cbo_RingingPatterns.SelectedItem as ISignalPattern;
+            if (Pattern != null)
+               Gen.Generate(GetUserRingingSettings(), Pattern);
             else
                Gen.Generate(GetUserRingingSettings());
          }
