@@ -5,7 +5,6 @@ using System.Drawing;
 using System.Text;
 using System.Windows.Forms;
 using Obtaza.cyneLin;
-using Obtaza.cyneLin.BaseClasses;
 
 
 namespace Obtaza
@@ -63,9 +62,7 @@ namespace Obtaza
             AMCtrl.SetGenerator(_5620.AMGenerator);
             EchoCtrl.SetGenerator(_5620.EchoGenerator);
             DetectedCtrl.SetList(_5620.DetectedSignals);
-            // Capabilities is read through the AI5620_PrimaryApplication cast, so this line throws
-            // if the connected object is not of that type.
-            TelIntCtrl.SetTelInt(_5620.TelInt, ((AI5620_PrimaryApplication)_5620).Capabilities);
+            TelIntCtrl.SetTelInt(_5620.TelInt, _5620.Capabilities);
             DigitalIO.SetDigitalIO(_5620.DigitalIO);
             MeterCtrl.SetMeter(_5620.Meter);
             PatternCtrl.SetGenerator(_5620.PatternGenerator);

@@ -96,8 +96,7 @@ namespace Obtaza.Controls
             try
             {
                 aiDevice dev = GetDeviceReference();
-                bool NotNull = (dev != null);
-                bool Connected = NotNull && dev.IsConnected;
+                bool Connected = dev != null && dev.IsConnected;
                 btn_Connect.Enabled = !Connected;
                 btn_Disconnect.Enabled = Connected;
                 tab_Main.Enabled = Connected;

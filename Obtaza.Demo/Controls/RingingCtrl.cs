@@ -82,13 +82,12 @@ namespace Obtaza.Controls
             throw new Exception("Invalid ringing frequency");
          if (!double.TryParse(txt_DC.Text, out dcbias))
             throw new Exception("Invalid dc level");
-         Ringing R = new Ringing(
+         return new Ringing(
             SignalLevel.InVrms(ringlevel),
             Frequency.InHz(ringfreq),
             DCVoltage.InVolts(dcbias),
             (Waveshape) cbo_Waveshape.SelectedItem
          );
-         return R;
       }
 
       /// <summary>

@@ -136,9 +136,7 @@ namespace Obtaza.Controls
             try
             {
                 // Every start begins at a phase of 0 degrees.
-                Phase Degrees = Phase.InDegrees(0);
-
-                this.Tone.Generate(this.ParseControlsSettings(),Degrees);
+                this.Tone.Generate(this.ParseControlsSettings(), Phase.InDegrees(0));
                 this.RefreshControls();
             }
             catch (Exception Ex)

@@ -204,7 +204,7 @@ Public Class AI5620Tests
 
     <Fact>
     Public Sub RingerLoadAndDCResistancesAreSetAndTheOffHookOneCarriesTheLoop()
-        Dim Limits = DirectCast(TE, BaseClasses.AI5620_PrimaryApplication).Capabilities
+        Dim Limits = TE.Capabilities
         With TE.TelInt
             .RingerLoad = 3
             Assert.Equal(3.0, .RingerLoad)
