@@ -4,7 +4,7 @@
 Public Class WaveFileTests
     Implements IDisposable
 
-    Private ReadOnly Dir As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "t6wave" & Guid.NewGuid().ToString("N"))).FullName
+    Private ReadOnly Dir As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "wavefile" & Guid.NewGuid().ToString("N"))).FullName
 
     Public Sub Dispose() Implements IDisposable.Dispose
         IO.Directory.Delete(Dir, True)
