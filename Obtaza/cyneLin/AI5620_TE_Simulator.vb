@@ -1285,14 +1285,12 @@ Namespace cyneLin
                   Exit Property
                 End If
               Case 2
-                ' NF2 holds the first filter and goes to N1Freq, and NF holds the second and goes
-                ' to N2Freq, so the bank order is kept.
-                Dim NF2 As NotchFilter = TryCast(FB.Filters(0), NotchFilter)
-                NF = TryCast(FB.Filters(1), NotchFilter)
-                If NF IsNot Nothing AndAlso NF2 IsNot Nothing Then
+                Dim FirstNotch As NotchFilter = TryCast(FB.Filters(0), NotchFilter)
+                Dim SecondNotch As NotchFilter = TryCast(FB.Filters(1), NotchFilter)
+                If SecondNotch IsNot Nothing AndAlso FirstNotch IsNot Nothing Then
                   With _App
-                    .HopSet("Filter.N1Freq", True) = NF2.CenterFrequency.Value
-                    .HopSet("Filter.N2Freq", True) = NF.CenterFrequency.Value
+                    .HopSet("Filter.N1Freq", True) = FirstNotch.CenterFrequency.Value
+                    .HopSet("Filter.N2Freq", True) = SecondNotch.CenterFrequency.Value
                     .HopSet("Filter.NumNotch", True) = 2
                     .Release()
                   End With
@@ -1754,7 +1752,7 @@ Namespace cyneLin
               End Select
             End If
 
-            Dim LF = DirectCast(Nothing, LowPassFilter), HF = DirectCast(Nothing, HighPassFilter)
+            Dim LF As LowPassFilter = Nothing, HF As HighPassFilter = Nothing
 
             ' A band pass needs exactly one 4th-order Butterworth low pass and one high pass, in
             ' either order. A duplicate, a different order or classification, or any other filter
@@ -2231,13 +2229,13 @@ Namespace cyneLin
       Friend Overrides Sub Initialize()
         ' Failing to start the script is Critical and stops Initialize. The pattern and FSK
         ' processes are looked up only after the main script is running.
-        Dim Proc = _App.Scripting.RunScript(1, My.Resources.ai5620SupportScript)
+        Dim Proc = _App.Scripting.RunScript(ProcessAssignment.MainProcess, My.Resources.ai5620SupportScript)
         If Proc Is Nothing Then Throw New aiDeviceException("Unable to launch support script", ExceptionSeverity.Critical)
 
         _Notifier = New MainProcess(Me, Proc)
 
-        _Pattern = New PatternGeneratorProcess(Me, _App.Scripting(2))
-        _FSKDecoder = New FSKDecoderProcess(Me, _App.Scripting(3))
+        _Pattern = New PatternGeneratorProcess(Me, _App.Scripting(ProcessAssignment.Pattern))
+        _FSKDecoder = New FSKDecoderProcess(Me, _App.Scripting(ProcessAssignment.FSK))
       End Sub
 
       Friend Overrides Sub Shutdown()
@@ -2567,14 +2565,14 @@ Namespace cyneLin
         With _App
           ' The old state is read in the same batch as the write, and a notification is raised
           ' only when the interface had been connected. Repeated calls do not notify twice.
-          Dim OD = .Queue_HopGet("TelInt.Disconnect", 0.0, Nothing)
+          Dim WasDisconnected = .Queue_HopGet("TelInt.Disconnect", 0.0, Nothing)
           .HopSet("TelInt.Disconnect", True) = 1
           ' The timer is read after the write in the same batch, so the returned stamp follows the
           ' disconnect.
           Dim C = .Queue_HopGet("TimerA.Value", 0.0, Nothing)
           .Release()
           Dim Stamp = .Time.DeviceTimerToTimeStamp(C.Response)
-          If OD.Response = 0 Then
+          If WasDisconnected.Response = 0 Then
             .NotificationDelivery(New ActionNotification(_App, Stamp, ActionType.Telephone_Interface_Disconnected))
           End If
           Return Stamp

@@ -350,7 +350,7 @@ Namespace cyneLin
 
 #Region " Waveform Shape Loading "
 
-        Private Sub LoadCustomWaveshape1(ByVal Shape As CustomWaveShape) Implements ICustomWaveshapeCapableApplication.LoadCustomWaveshape
+        Private Sub LoadCustomWaveshape(ByVal Shape As CustomWaveShape) Implements ICustomWaveshapeCapableApplication.LoadCustomWaveshape
             ' A shape whose ID matches the one already loaded is not sent again, even if its
             ' samples have changed since.
             If _CustomShape IsNot Nothing AndAlso _CustomShape.ID = Shape.ID Then Return
@@ -550,7 +550,7 @@ Namespace cyneLin
         ''' <summary>
         ''' Taken from the status manager's record of hook notifications.
         ''' </summary>
-        Private Function IsOffHood() As Boolean Implements IRingingCapableApplication.IsOffHook
+        Private Function IRingingCapableApplication_IsOffHook() As Boolean Implements IRingingCapableApplication.IsOffHook
             Return [Status].IsOffHook
         End Function
 
@@ -634,26 +634,26 @@ Namespace cyneLin
 
 #Region " Capabilities "
         Protected Overrides Function CreateCapabilities(ByVal Device As HALFirmwareDevice, ByVal Info As HALFirmwareDescriptor) As ICapabilities
-            Dim fitted As Boolean = False
-            ' Item 129 of the unit parameter data sets the fitted flag passed to
+            Dim HighOutputOption As Boolean = False
+            ' Item 129 of the unit parameter data sets the HighOutputOption flag passed to
             ' AI7280Capabilities: any non-zero integer makes it True. A missing file or item
             ' leaves it False. A non-integer item is reported as a minor exception and also leaves
             ' it False.
             Dim UPD = DirectCast(_Flash(FileID.UnitParameterData()), FileSystems.FlashFileSystem.FlashFile)
             If UPD IsNot Nothing Then
                 With UPD
-                    Dim iUpd As FileItem = .ItemByNumber(129)
+                    Dim iUpd As FileItem = .ItemByNumber(UPDIndex.Expanded_Output_Enable)
                     If iUpd IsNot Nothing Then
                         If iUpd.ItemType <> FileItem.eItemType.IntegerItem Then
-                            OnException(New aiDeviceException("Found unexpected non-integer value at UPD index " & 129 & ". Default value is assumed.", ExceptionSeverity.Minor))
+                            OnException(New aiDeviceException("Found unexpected non-integer value at UPD index " & CInt(UPDIndex.Expanded_Output_Enable) & ". Default value is assumed.", ExceptionSeverity.Minor))
                         Else
                             Dim iInt = TryCast(iUpd, ItemInteger)
-                            fitted = iInt.Value <> 0
+                            HighOutputOption = iInt.Value <> 0
                         End If
                     End If
                 End With
             End If
-            _Capabilities = New AI7280Capabilities(fitted, Info)
+            _Capabilities = New AI7280Capabilities(HighOutputOption, Info)
             Return _Capabilities
         End Function
 #End Region
@@ -735,11 +735,11 @@ Namespace cyneLin
                         ' of the next fetch, and only if the device then reported at least one
                         ' captured digit. The first fetch deletes nothing.
                         If _DeleteDTMF Then .HopSet("DTMFCap.Delete", True) = 1
-                        Dim r3 = .Queue_HopGet("DTMFCap.NumDigits", 0, Nothing)
+                        Dim DigitCount = .Queue_HopGet("DTMFCap.NumDigits", 0, Nothing)
                         ' Slot 0 is read every time, so moving through the captured digits relies
                         ' on the delete at the start of the following fetch.
                         .HopSet("DTMFCap.Index", True) = 0
-                        Dim r2 = .Queue_HopGet("DTMFCap.Digit", 0, Nothing)
+                        Dim Digit = .Queue_HopGet("DTMFCap.Digit", 0, Nothing)
                         ' All of these reads are queued and flushed by the single Release below,
                         ' so they come back from one exchange.
                         Dim nHF As INumericResponse = .Queue_HopGet("DTMFCap.HighFreq", -1, Nothing)
@@ -750,19 +750,19 @@ Namespace cyneLin
                         Dim nED As INumericResponse = .Queue_HopGet("DTMFCap.StopTime", -1, Nothing)
                         .Release()
                         ' A digit response of 0 or less produces no notification. The stop time is
-                        ' passed only when the device reported at least one digit; otherwise d2
+                        ' passed only when the device reported at least one digit; otherwise StopTime
                         ' stays empty.
-                        If r2.Response > 0 Then
-                            Dim d2 As Nullable(Of Double)
-                            If r3.Response > 0 Then d2 = nED.Response
+                        If Digit.Response > 0 Then
+                            Dim StopTime As Nullable(Of Double)
+                            If DigitCount.Response > 0 Then StopTime = nED.Response
                             _App.Notifier.DTMF(nST.Response, _
-                                               d2, Frequency.InHz(nHF.Response), _
+                                               StopTime, Frequency.InHz(nHF.Response), _
                                                Frequency.InHz(nLF.Response), _
                                                SignalLevel.InVrms(nHL.Response), _
                                                SignalLevel.InVrms(nLL.Response))
                         End If
                         SyncLock _Lock
-                            _DeleteDTMF = r3.Response > 0
+                            _DeleteDTMF = DigitCount.Response > 0
                             ' The counter is decremented under the lock and never below zero, so
                             ' packets counted during a fetch are not lost.
                             If _FetchDTMF > 0 Then
@@ -900,14 +900,14 @@ Namespace cyneLin
                         ' Only Cadence and RepeatingCadence are accepted. A plain Cadence runs
                         ' once and ends inactive.
                         If Pattern IsNot Nothing Then
-                            Dim count = 1, steady = False
+                            Dim count = 1, IsActiveAfter = False
                             Dim c = TryCast(Pattern, Cadence)
                             If c Is Nothing Then _
                                 Throw New NotSupportedException("Pattern " & TypeName(Pattern) & " is not supported in this context. Try " & GetType(Cadence).Name & " or " & GetType(RepeatingCadence).Name)
                             Dim rc = TryCast(c, RepeatingCadence)
                             If rc IsNot Nothing Then
                                 count = rc.RepeatCount
-                                steady = rc.IsActiveAfter
+                                IsActiveAfter = rc.IsActiveAfter
                             End If
                             ' This is checked before any variable is poked, so a rejected pattern
                             ' leaves the script's previous settings in place.
@@ -928,7 +928,7 @@ Namespace cyneLin
                                     End If
                                 End If
                             End If
-                            .Poke(LocalVariable.PatternFinalState, True, "Pattern final state") = steady
+                            .Poke(LocalVariable.PatternFinalState, True, "Pattern final state") = IsActiveAfter
                         Else
                             ' Without a pattern, zero cycles and zero intervals are sent, with the
                             ' final state active.
@@ -1052,12 +1052,12 @@ Namespace cyneLin
                 ' same scripting engine and must match ProcessAssignment (PatternGenerator 2,
                 ' Activator 3, FSKDetector 4). If the launch fails, a critical exception is
                 ' thrown.
-                Dim p = _App.Scripting.RunScript(1, My.Resources.ai7280SupportScript)
+                Dim p = _App.Scripting.RunScript(ProcessAssignment.MainProcess, My.Resources.ai7280SupportScript)
                 If p Is Nothing Then Throw New aiDeviceException("Unable to launch support script", ExceptionSeverity.Critical)
                 _Notifier = New MainProcess(Me, p)
-                _Activator = New ActivatorProcess(Me, _App.Scripting(3))
-                _Pattern = New PatternGeneratorProcess(Me, _App.Scripting(2))
-                _FSKDecoder = New FSKDecoderProcess(Me, _App.Scripting(4))
+                _Activator = New ActivatorProcess(Me, _App.Scripting(ProcessAssignment.Activator))
+                _Pattern = New PatternGeneratorProcess(Me, _App.Scripting(ProcessAssignment.PatternGenerator))
+                _FSKDecoder = New FSKDecoderProcess(Me, _App.Scripting(ProcessAssignment.FSKDetector))
                 ' These frames are built once and reused for every download packet. The DC frame's
                 ' channel order is voltage then current.
                 _DCSampleFrame = New SampleWriterFrame(DCRecordingManager.DefaultSampleRate)
@@ -1169,25 +1169,25 @@ Namespace cyneLin
                                             Throw New System.IO.InvalidDataException("Malformed startup packet detected. Too few tokens.")
                                         End If
                                         Dim HS As Double
-                                        Dim TimerA As Double = 100
+                                        Dim RolloverSeconds As Double = 100
                                         If Not Double.TryParse(sComponents(1), Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, HS) Then
                                             Throw New System.IO.InvalidDataException("Malformed startup packet detected. Bad hookswitch value.")
                                         End If
-                                        If Not Double.TryParse(sComponents(2), Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, TimerA) Then
+                                        If Not Double.TryParse(sComponents(2), Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, RolloverSeconds) Then
                                             Throw New System.IO.InvalidDataException("Malformed startup packet detected. Bad hookswitch value.")
                                         End If
                                         ' The rollover interval is set before Start so the time
                                         ' base begins with the device's rollover period. The
                                         ' initial line state is then reported at the time base
                                         ' epoch.
-                                        _App.Time.RolloverInterval = TimerA
+                                        _App.Time.RolloverInterval = RolloverSeconds
                                         _App.Time.Start()
                                         Dim LineState As Telephone_Line_State = Telephone_Line_State.On_Hook
                                         ' Any non-zero hookswitch value counts as off hook.
                                         If HS <> 0 Then LineState = Telephone_Line_State.Off_Hook
                                         Dim t = _App.Time.Epoch
                                         _App.NotificationDelivery(New SignalDetectedNotification(_App, t, New DetectedLineStateChange(t, LineState)))
-                                        .TraceName &= [Enum].GetName(LineState.GetType(), LineState) & " with timer rollover at = " & TimerA & " seconds"
+                                        .TraceName &= [Enum].GetName(LineState.GetType(), LineState) & " with timer rollover at = " & RolloverSeconds & " seconds"
 
                                     ' Hook and generator tokens carry a device timer value in the
                                     ' second field, which is converted to a TimeStamp. A missing
@@ -1438,8 +1438,7 @@ Namespace cyneLin
                 ' A line state change older than the last accepted one is ignored, so a late
                 ' notification cannot undo a newer hook state. An equal time is accepted.
                 If _LastLinestate IsNot Nothing AndAlso sd.Time < _LastLinestate Then Return
-                Dim x = sc.State
-                Select Case x
+                Select Case sc.State
                     Case Telephone_Line_State.Off_Hook
                         _IsOffhook = True
                         _LastLinestate = sd.Time
@@ -1674,43 +1673,43 @@ Namespace cyneLin
                     Dim rDC = .Queue_HopGet("Measure.DCSmoothing", 0, Nothing)
                     .Release()
                     ' Each smoothing value read from the device is mapped to the setting whose
-                    ' table value is nearest; v2 starts below zero so the first setting is always
+                    ' table value is nearest; BestSmooth starts below zero so the first setting is always
                     ' taken as the initial best. If the device value is not exactly a table value,
                     ' the nearest one is written back. Example: an AC smoothing of 0.999 is 0.0004
                     ' from Slow (0.9994) and 0.0008 from Very_Slow, so Slow is chosen and 0.9994
                     ' is written.
-                    Dim v1 As Double = -1
-                    Dim v2 As Double = -1
-                    Dim m As ACMeasurementSpeed = 0
+                    Dim MinDiff As Double = -1
+                    Dim BestSmooth As Double = -1
+                    Dim BestSpeed As ACMeasurementSpeed = 0
                     For Each setting As ACMeasurementSpeed In [Enum].GetValues(GetType(ACMeasurementSpeed))
                         Dim smoothing = ACMeterSpeedToSmoothing(setting)
-                        Dim v3 = Math.Abs(rAC.Response - smoothing)
-                        If v2 < 0 OrElse v3 < v1 Then
-                            v2 = smoothing
-                            v1 = v3
-                            m = setting
+                        Dim Diff = Math.Abs(rAC.Response - smoothing)
+                        If BestSmooth < 0 OrElse Diff < MinDiff Then
+                            BestSmooth = smoothing
+                            MinDiff = Diff
+                            BestSpeed = setting
                         End If
                     Next
-                    _ACMeasureSpeed = m
-                    If v2 <> rAC.Response Then
+                    _ACMeasureSpeed = BestSpeed
+                    If BestSmooth <> rAC.Response Then
                         .HopSet("Measure.Smoothing", True) = ACMeterSpeedToSmoothing(_ACMeasureSpeed)
                     End If
-                    v1 = -1
-                    v2 = -1
-                    Dim m2 As DCMeasurementSpeed = 0
+                    MinDiff = -1
+                    BestSmooth = -1
+                    Dim BestDCSpeed As DCMeasurementSpeed = 0
                     For Each setting2 As DCMeasurementSpeed In [Enum].GetValues(GetType(DCMeasurementSpeed))
                         Dim smoothing2 = DCMeterSpeedToSmoothing(setting2)
-                        Dim v3 = Math.Abs(rDC.Response - smoothing2)
-                        If v2 < 0 OrElse v3 < v1 Then
-                            v2 = smoothing2
-                            v1 = v3
-                            m2 = setting2
+                        Dim Diff = Math.Abs(rDC.Response - smoothing2)
+                        If BestSmooth < 0 OrElse Diff < MinDiff Then
+                            BestSmooth = smoothing2
+                            MinDiff = Diff
+                            BestDCSpeed = setting2
                         End If
                     Next
-                    _DCMeasureSpeed = m2
+                    _DCMeasureSpeed = BestDCSpeed
 
-                    If v2 <> rDC.Response Then
-                        .HopSet("Measure.DCSmoothing", True) = DCMeterSpeedToSmoothing(m2)
+                    If BestSmooth <> rDC.Response Then
+                        .HopSet("Measure.DCSmoothing", True) = DCMeterSpeedToSmoothing(BestDCSpeed)
                     End If
                     .Release()
                 End With
@@ -2001,8 +2000,8 @@ Unsupported:
                     _App.HopSet("Filter.Type") = 8
                     Return
                 End If
-                Dim wtf = TryCast(value, WeightingFilter)
-                If wtf IsNot Nothing Then
+                Dim WF = TryCast(value, WeightingFilter)
+                If WF IsNot Nothing Then
                     Dim cmf = TryCast(value, CMessageFilter)
                     If cmf IsNot Nothing Then
                         _App.HopSet("Filter.Type") = 9
@@ -2357,14 +2356,14 @@ Unsupported:
             ''' </summary>
             Private Sub Synchronize() Implements IAppSupportObject.Synchronize
                 With _App
-                    Dim r As INumericResponse = .Queue_HopGet("TelInt.Current", 0, Nothing)
-                    Dim r2 As INumericResponse = .Queue_HopGet("TelInt.OSI", 0, Nothing)
+                    Dim Current As INumericResponse = .Queue_HopGet("TelInt.Current", 0, Nothing)
+                    Dim Osi As INumericResponse = .Queue_HopGet("TelInt.OSI", 0, Nothing)
                     .Release()
-                    _IsDisconnected = r2.Response <> 0
+                    _IsDisconnected = Osi.Response <> 0
                     _SourceCurrent = DCCurrent.InMilliAmps(26)
                     _SourceMode = TelIntSourceMode.Constant_Voltage
-                    If r.Response > 0 Then
-                        _SourceCurrent = DCCurrent.InMilliAmps(r.Response)
+                    If Current.Response > 0 Then
+                        _SourceCurrent = DCCurrent.InMilliAmps(Current.Response)
                         _SourceMode = TelIntSourceMode.Constant_Current
                     End If
                 End With
@@ -2438,11 +2437,11 @@ Unsupported:
             Public ReadOnly Property LineState() As Telephone_Line_State Implements ITelephoneInterface.LineState
                 Get
                     With _App
-                        Dim r = .Queue_HopGet("TelInt.OSI", 0, Nothing)
-                        Dim r2 = .Queue_HopGet("TelInt.HookDetect", 0, Nothing)
+                        Dim Osi = .Queue_HopGet("TelInt.OSI", 0, Nothing)
+                        Dim HookDetect = .Queue_HopGet("TelInt.HookDetect", 0, Nothing)
                         .Release()
-                        If r.Response <> 0 Then Return Telephone_Line_State.Disconnected
-                        If r2.Response <> 0 Then Return Telephone_Line_State.Off_Hook
+                        If Osi.Response <> 0 Then Return Telephone_Line_State.Disconnected
+                        If HookDetect.Response <> 0 Then Return Telephone_Line_State.Off_Hook
                     End With
                     Return Telephone_Line_State.On_Hook
                 End Get
@@ -2585,12 +2584,12 @@ Unsupported:
                 If AtTime Is Nothing Then
                     AtTime = _App.Time.Now + TimeInterval.InMilliseconds(1000)
                 End If
-                Dim r As Integer = 0
-                Dim s As Double = 0.0
-                _App.Time.TimeStampToRollCountAndTimerValue(AtTime, r, s)
+                Dim RollCount As Integer = 0
+                Dim TimerValue As Double = 0.0
+                _App.Time.TimeStampToRollCountAndTimerValue(AtTime, RollCount, TimerValue)
                 With _App
-                    .HopSet("Scheduler.AtCount", True) = r
-                    .HopSet("Scheduler.AtTimer", True) = s
+                    .HopSet("Scheduler.AtCount", True) = RollCount
+                    .HopSet("Scheduler.AtTimer", True) = TimerValue
                     .HopSet("Scheduler.Parameter", True) = 1
                     .HopSet("Scheduler.Action", True) = 50
                     .Release()
@@ -2648,12 +2647,12 @@ Unsupported:
             End Sub
             Public Sub Connect(ByVal AtTime As TimeStamp)
                 If AtTime IsNot Nothing Then
-                    Dim r As Integer = 0
-                    Dim s As Double = 0.0
-                    _App.Time.TimeStampToRollCountAndTimerValue(AtTime, r, s)
+                    Dim RollCount As Integer = 0
+                    Dim TimerValue As Double = 0.0
+                    _App.Time.TimeStampToRollCountAndTimerValue(AtTime, RollCount, TimerValue)
                     With _App
-                        .HopSet("Scheduler.AtCount", True) = r
-                        .HopSet("Scheduler.AtTimer", True) = s
+                        .HopSet("Scheduler.AtCount", True) = RollCount
+                        .HopSet("Scheduler.AtTimer", True) = TimerValue
                         .HopSet("Scheduler.Parameter", True) = 0
                         .HopSet("Scheduler.Action", True) = 50
                         .Release()
@@ -2697,12 +2696,12 @@ Unsupported:
                     End With
                     Return
                 End If
-                Dim r As Integer = 0
-                Dim s As Double = 0.0
-                _App.Time.TimeStampToRollCountAndTimerValue(AtTime, r, s)
+                Dim RollCount As Integer = 0
+                Dim TimerValue As Double = 0.0
+                _App.Time.TimeStampToRollCountAndTimerValue(AtTime, RollCount, TimerValue)
                 With _App
-                    .HopSet("Scheduler.AtCount", True) = r
-                    .HopSet("Scheduler.AtTimer", True) = s
+                    .HopSet("Scheduler.AtCount", True) = RollCount
+                    .HopSet("Scheduler.AtTimer", True) = TimerValue
                     .HopSet("Scheduler.Parameter", True) = CInt(target)
                     .HopSet("Scheduler.Action", True) = 49
                     .Release()
@@ -2804,7 +2803,7 @@ Unsupported:
                 Get
                     If _RecordingSampleRate Is Nothing Then Return TimeInterval.InSeconds(0)
                     ' Example: 16385 DC samples at 1000 Hz give 16.385 s.
-                    Return TimeInterval.InSeconds(RecordedSamples / CDbl(CType(_RecordingSampleRate, PhysicalMeasure)))
+                    Return TimeInterval.InSeconds(RecordedSamples / _RecordingSampleRate.Value)
                 End Get
             End Property
             Public Overrides Sub StopRecording()
@@ -2918,7 +2917,7 @@ Unsupported:
             End Sub
             Public Overrides ReadOnly Property SampleRate() As Frequency
                 Get
-                    Dim v = CDbl(_App.HopGet("ACCap.Mode", 0))
+                    Dim v = _App.HopGet("ACCap.Mode", 0)
                     Select Case v
                         Case 0
                             Return HighSampleRate
