@@ -71,18 +71,18 @@ Namespace cyneLin
                 Throw New System.ArgumentException("At least one time interval must be specified for this cadence")
             End If
             '
-            Dim Temp As New List(Of OnOffPattern)
+            Dim Pairs As New List(Of OnOffPattern)
             ' Values are paired as on, off. For example, five values a, b, c, d, e give 5 \ 2 = 2
             ' pairs, (a, b) and (c, d); the leftover e becomes (e, 0) below.
             For I = 0 To (OnOffTiming.Count \ 2) - 1 'this yields (n div 2)-1
-                Temp.Add(New OnOffPattern(OnOffTiming(2 * I), OnOffTiming(2 * I + 1)))
+                Pairs.Add(New OnOffPattern(OnOffTiming(2 * I), OnOffTiming(2 * I + 1)))
             Next
             If OnOffTiming.Count Mod 2 <> 0 Then
                 ' An odd count ends with an on time and a zero off time.
-                Temp.Add(New OnOffPattern(OnOffTiming(OnOffTiming.Count - 1), TimeInterval.InMilliseconds(0)))
+                Pairs.Add(New OnOffPattern(OnOffTiming(OnOffTiming.Count - 1), TimeInterval.InMilliseconds(0)))
             End If
             '
-            Me.OnOffTiming = New System.Collections.ObjectModel.ReadOnlyCollection(Of OnOffPattern)(Temp.ToArray)
+            Me.OnOffTiming = New System.Collections.ObjectModel.ReadOnlyCollection(Of OnOffPattern)(Pairs.ToArray)
             '
         End Sub
         '

@@ -54,7 +54,7 @@ Namespace cyneLin
             Add(CType(Comment, Object))
         End Sub
 
-        Private Sub _Trace_Changed(ByVal Sender As Object, ByVal E As System.EventArgs) Handles _Items.Changed
+        Private Sub _Items_Changed(ByVal Sender As Object, ByVal E As System.EventArgs) Handles _Items.Changed
             RaiseEvent Changed(Me, EventArgs.Empty)
         End Sub
 

@@ -7,7 +7,7 @@ Public Class DTMFDetector
     Implements IAppSupportObject
 
     Private _App As HALFirmwareDevice
-    Private Const DefaultFrequencyTollerance As Double = 1.5
+    Private Const DefaultFrequencyTolerance As Double = 1.5
 
     Friend Sub New(ByVal LinkedTo As HALFirmwareDevice)
         _App = LinkedTo
@@ -25,7 +25,7 @@ Public Class DTMFDetector
         Me.LevelThreshold = SignalLevel.IndBV(-40)
         With _App
             .HopSet("DTMF.Enable") = 1
-            .HopSet("DTMF.FreqTol") = DefaultFrequencyTollerance
+            .HopSet("DTMF.FreqTol") = DefaultFrequencyTolerance
             .Release()
         End With
     End Sub
@@ -33,7 +33,7 @@ Public Class DTMFDetector
     Friend Sub Synchronize() Implements IAppSupportObject.Synchronize
         With _App
             .HopSet("DTMF.Enable") = 1
-            .HopSet("DTMF.FreqTol") = DefaultFrequencyTollerance
+            .HopSet("DTMF.FreqTol") = DefaultFrequencyTolerance
             .Release()
         End With
     End Sub

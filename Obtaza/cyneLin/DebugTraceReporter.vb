@@ -19,16 +19,14 @@ Namespace cyneLin
         Public Shared Sub GetReport(ByVal Obj As Object, ByRef F As System.IO.TextWriter, Optional ByVal RecursionLevels As Integer = 0)
             If Obj Is Nothing Then Exit Sub
             If F Is Nothing Then Exit Sub
-            Dim TT As Type = Obj.GetType()
-            Dim NR As Boolean = False
+            Dim ObjType As Type = Obj.GetType()
+            Dim NoRecursion As Boolean = False
             ' The attribute is looked up on the object's runtime type, including inherited
             ' attributes. It stops recursion into all of this object's property values.
-            For Each A In TT.GetCustomAttributes(True)
-                If TypeOf A Is DebugTraceNoRecursionAttribute Then NR = True
+            For Each A In ObjType.GetCustomAttributes(True)
+                If TypeOf A Is DebugTraceNoRecursionAttribute Then NoRecursion = True
             Next
-            Dim PL As PropertyInfo() = TT.GetProperties(BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Public)
-            For Each PI In PL
-                Dim P As PropertyInfo = PI
+            For Each P As PropertyInfo In ObjType.GetProperties(BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Public)
                 If Not P.CanRead Then Continue For
                 ' Indexed properties are skipped because they cannot be read without arguments.
                 If P.GetIndexParameters().Count() = 0 Then
@@ -36,12 +34,12 @@ Namespace cyneLin
                     Try
                         Dim V As Object = P.GetValue(Obj, {})
                         Dim VS As String = ""
-                        Dim PN As String = PI.Name.Replace("_"c, " "c)
+                        Dim PN As String = P.Name.Replace("_"c, " "c)
                         If V IsNot Nothing Then VS = V.ToString
                         ' Values whose text contains the property's type name are not written,
                         ' which drops most objects that use the default ToString.
                         If Not VS.Contains(P.PropertyType.Name) Then F.WriteLine(PN & "=" & VS)
-                        If V IsNot Nothing AndAlso RecursionLevels > 0 AndAlso Not NR Then GetReport(V, F, RecursionLevels - 1)
+                        If V IsNot Nothing AndAlso RecursionLevels > 0 AndAlso Not NoRecursion Then GetReport(V, F, RecursionLevels - 1)
                     Catch ex As Exception
 
                     End Try

@@ -313,26 +313,26 @@ Namespace cyneLin
         Case SignalType.LineReversal, SignalType.Ringing
           ResetFlashDetector()
         Case Else
-          Dim VE As DetectedLineStateChange = TryCast(SN.Signal, DetectedLineStateChange)
-          If (VE IsNot Nothing) Then
+          Dim Edge As DetectedLineStateChange = TryCast(SN.Signal, DetectedLineStateChange)
+          If (Edge IsNot Nothing) Then
             'deal with possible flash state (any on-hook)
             Select Case _FlashState
               Case FlashState.Idle
-                Select Case VE.State
+                Select Case Edge.State
                   Case Telephone_Line_State.Off_Hook, Telephone_Line_State.In_Use
                     'off-hook events that do not follow on-hook events do not
                     'constitute a possible line flash state, therfore, only track
                     'off-hook events that are self-transitional
-                    _FlashArmedState = VE.State
+                    _FlashArmedState = Edge.State
                     _FlashState = FlashState.Armed
                   Case Telephone_Line_State.On_Hook
 
                 End Select
               Case FlashState.Armed
                 If (_FirstFlashEdge Is Nothing) Then
-                  If (VE.State = Telephone_Line_State.On_Hook) Then
+                  If (Edge.State = Telephone_Line_State.On_Hook) Then
                     'start on-hook time
-                    _FirstFlashEdge = VE
+                    _FirstFlashEdge = Edge
                   Else
                     ' A second non-on-hook edge while armed, with no on-hook seen, returns to
                     ' Idle. The next such edge arms again.
@@ -342,11 +342,11 @@ Namespace cyneLin
                 Else
                   'the line is transitioning back to the last self-transitioned state
                   'the current state (that is not on-hook)
-                  If (VE.State = _FlashArmedState) AndAlso (_FlashEnable) Then
+                  If (Edge.State = _FlashArmedState) AndAlso (_FlashEnable) Then
                     'the line has returned to the state prior to the last on-hook transition
                     'if we have seen the minimum On-Hook (flash) interval, then we have a 
                     'line flash and should notify it.
-                    Dim FlashDuration As TimeInterval = VE.Time - _FirstFlashEdge.Time
+                    Dim FlashDuration As TimeInterval = Edge.Time - _FirstFlashEdge.Time
                     If ((FlashDuration >= _LineFlashDurationMinimum) AndAlso _
                     (FlashDuration <= _LineFlashDurationMaximum)) Then
                       'the flash has (prior to this transition) already lasted the minimum interval
@@ -357,7 +357,7 @@ Namespace cyneLin
                       'last line state event before the start of the line state change edge that 
                       'triggered the flash state to be armed.
 
-                      _App.NotificationDelivery(New SignalDetectedNotification(_App, _FirstFlashEdge.Time, New DetectedLineFlash(_FirstFlashEdge, VE)))
+                      _App.NotificationDelivery(New SignalDetectedNotification(_App, _FirstFlashEdge.Time, New DetectedLineFlash(_FirstFlashEdge, Edge)))
 
 
                     Else
@@ -371,7 +371,7 @@ Namespace cyneLin
 
                   ' Re-arming here keeps the _FlashArmedState set on the earlier Idle-to-Armed
                   ' step.
-                  Select Case VE.State
+                  Select Case Edge.State
                     Case Telephone_Line_State.Off_Hook, Telephone_Line_State.In_Use
                       'flashes are possible
                       _FlashState = FlashState.Armed
@@ -582,7 +582,7 @@ Namespace cyneLin
 
     Private _App As HALFirmwareDevice
     Private _Carrier As ToneGenerator = Nothing
-    Private _Modualtor As ToneGenerator = Nothing
+    Private _Modulator As ToneGenerator = Nothing
     Private _Reservations As New List(Of IReservationTicket)
     Private _Tones As New List(Of ToneGenerator)
     Friend Sub New(ByVal LinkedTo As HALFirmwareDevice)
@@ -596,7 +596,7 @@ Namespace cyneLin
         Dim TG As ToneGenerator = TryCast(FI.GetValue(_App), ToneGenerator)
         If Not (TG Is Nothing) Then
           If ((TG.SpecialPurpose And ToneGenerator.SpecialFunction.AM_Modulator) <> ToneGenerator.SpecialFunction.None) Then
-            If (_Modualtor Is Nothing) Then _Modualtor = TG
+            If (_Modulator Is Nothing) Then _Modulator = TG
           ElseIf ((TG.SpecialPurpose And ToneGenerator.SpecialFunction.AM_Carrier) <> ToneGenerator.SpecialFunction.None) Then
             If (_Carrier Is Nothing) Then _Carrier = TG
           End If
@@ -605,8 +605,8 @@ Namespace cyneLin
 
 
       ' Both roles must be filled, or construction fails.
-      If (_Carrier Is Nothing OrElse _Modualtor Is Nothing) Then Throw New NotSupportedException("The application " & LinkedTo.ToString & " does not support AM modulation")
-      _Tones.Add(_Modualtor)
+      If (_Carrier Is Nothing OrElse _Modulator Is Nothing) Then Throw New NotSupportedException("The application " & LinkedTo.ToString & " does not support AM modulation")
+      _Tones.Add(_Modulator)
       _Tones.Add(_Carrier)
 
     End Sub
@@ -624,7 +624,7 @@ Namespace cyneLin
     Public Sub Update(ByVal Tone As AMTone)
       If IsReserved Then Exit Sub
       _Carrier.Update(Me, Tone, True)
-      _Modualtor.Update(Me, Tone, True)
+      _Modulator.Update(Me, Tone, True)
       _App.Release()
     End Sub
     Public Sub Generate(ByVal Tone As AMTone)
@@ -638,7 +638,7 @@ Namespace cyneLin
       If IsReserved Then Exit Sub
       If Me._State = SignalGeneratorState.Inactive Then Exit Sub
       _Carrier.StopGenerator(Me, True)
-      _Modualtor.StopGenerator(Me, True)
+      _Modulator.StopGenerator(Me, True)
       _App.Release()
       RevokeResourceReservations()
       _State = SignalGeneratorState.Inactive
@@ -651,7 +651,7 @@ Namespace cyneLin
       CheckReservation(Requestor)
       If Not AreResourcesReserved Then ReserveResources()
       _Carrier.Update(Me, Tone, Queue)
-      _Modualtor.Update(Me, Tone, Queue)
+      _Modulator.Update(Me, Tone, Queue)
       If Not Queue Then _App.Release()
     End Sub
     ''' <summary>
@@ -664,7 +664,7 @@ Namespace cyneLin
       If Not AreResourcesReserved Then ReserveResources()
       Update(Me, Tone, True)
       _Carrier.Generate(Me, StartingCarrierPhase, True)
-      _Modualtor.Generate(Me, StartingModulationPhase, True)
+      _Modulator.Generate(Me, StartingModulationPhase, True)
       _App.Release()
       _State = SignalGeneratorState.Active
     End Sub
@@ -672,7 +672,7 @@ Namespace cyneLin
       If (_State = SignalGeneratorState.Inactive) Then Exit Sub
       CheckReservation(Requestor)
       If Not AreResourcesReserved Then Throw New ResourceConflictException("unable to stop AM modulator: resources are not reserved properly")
-      _Modualtor.StopGenerator(Me, True)
+      _Modulator.StopGenerator(Me, True)
       _Carrier.StopGenerator(Me, True)
       _App.Release()
       ' A holder of the AM reservation keeps both generators across stop and start. They are
@@ -744,7 +744,7 @@ Namespace cyneLin
     Private ReadOnly Property AreResourcesReserved() As Boolean
       Get
         If _Carrier Is Nothing OrElse Not _Carrier.IsReservedBy(Me) OrElse _
-        _Modualtor Is Nothing OrElse Not _Modualtor.IsReservedBy(Me) Then
+        _Modulator Is Nothing OrElse Not _Modulator.IsReservedBy(Me) Then
           Return False
         End If
         Return True
@@ -757,12 +757,12 @@ Namespace cyneLin
     ''' </summary>
     Private Sub ReserveResources()
       Try
-        If (_Carrier Is Nothing OrElse _Modualtor Is Nothing) Then Throw New NotSupportedException("The application " & _App.ToString & " is not capable of AM modulation")
+        If (_Carrier Is Nothing OrElse _Modulator Is Nothing) Then Throw New NotSupportedException("The application " & _App.ToString & " is not capable of AM modulation")
 
         If (_Carrier.IsReserved AndAlso Not _Carrier.IsReservedBy(Me)) Then Throw New ResourceConflictException("Cannot reserve AM carrier tone generator: Already reserved by " & _Carrier.ReservedBy)
         _Reservations.Add(_Carrier.Reserve(Me))
-        If (_Modualtor.IsReserved AndAlso Not _Modualtor.IsReservedBy(Me)) Then Throw New ResourceConflictException("Cannot reserve AM modulator tone generator: Already reserved by " & _Modualtor.ReservedBy)
-        _Reservations.Add(_Modualtor.Reserve(Me))
+        If (_Modulator.IsReserved AndAlso Not _Modulator.IsReservedBy(Me)) Then Throw New ResourceConflictException("Cannot reserve AM modulator tone generator: Already reserved by " & _Modulator.ReservedBy)
+        _Reservations.Add(_Modulator.Reserve(Me))
       Catch ex As Exception
         RevokeResourceReservations()
         Throw ex

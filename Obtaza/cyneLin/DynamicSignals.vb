@@ -295,7 +295,6 @@ Namespace cyneLin
             ' root of the count, so zero components must not get past this point.
             If Frequencies Is Nothing OrElse Frequencies.Length <= 0 Then _
                 Throw New ArgumentException("At least one frequency must be specified to create a multi tone signal")
-            Dim tl As New List(Of Tone)
 
             ' Uncorrelated sinusoids add in power, so each of N components gets total/sqrt(N) Vrms
             ' and the combined RMS comes back to the total. For example, 1 Vrms over 2 frequencies
@@ -1434,11 +1433,11 @@ Namespace cyneLin
             Dim PTs As Integer = Samples.Length
             ' This is the population variance, taken as the mean of squares minus the square of
             ' the mean, on the raw samples before scaling. Rounding can make it slightly negative,
-            ' hence the clamp below. After the square root, vARIANCE holds the standard deviation.
-            Dim vARIANCE As Double = (Sum2 / PTs) - ((Sum * Sum) / (PTs * PTs))
-            If vARIANCE > 0 Then
-                vARIANCE = Math.Sqrt(vARIANCE)
-            Else : vARIANCE = 0
+            ' hence the clamp below. StdDev holds the variance until the square root below.
+            Dim StdDev As Double = (Sum2 / PTs) - ((Sum * Sum) / (PTs * PTs))
+            If StdDev > 0 Then
+                StdDev = Math.Sqrt(StdDev)
+            Else : StdDev = 0
             End If
             ' All-zero samples would make the scale below divide by zero.
             If Peak <= 0 Then Throw New ArgumentException("Cannot create a custom waveshape with all zero samples")
@@ -1447,7 +1446,7 @@ Namespace cyneLin
             ' 0, 2, 0, -2 the sum is 0 and the sum of squares is 8, so the variance is 8/4 = 2,
             ' the deviation about 1.414 and the crest factor about 0.707. A constant non-zero
             ' input has zero deviation and keeps -1.
-            If vARIANCE > 0 Then CF = 1 / vARIANCE
+            If StdDev > 0 Then CF = 1 / StdDev
             ' Scaling by 1/peak makes the largest magnitude exactly 1, so 0, 2, 0, -2 becomes 0,
             ' 1, 0, -1.
             Dim scale As Double = 1.0 / Peak

@@ -214,8 +214,7 @@ Namespace cyneLin
         Private Shared Function CreateMDMFMessage(ByVal Type As MessageType, ParamArray Parameters() As MDMFParameter) As MDMFCallerIDData
             ' The constructor builds the bytes, length and checksum and then validates them, so
             ' the returned message already has Problems and IsFormatValid set.
-            Dim Message As New MDMFCallerIDData(CByte(Type), Parameters)
-            Return Message
+            Return New MDMFCallerIDData(CByte(Type), Parameters)
         End Function
 
 #Region "Compound message builders"

@@ -30,11 +30,11 @@ Namespace cyneLin
             ' Scans the application's fields by reflection for a tone generator flagged for FSK,
             ' and the first match found is used. If none is flagged, _Tone stays Nothing and
             ' ReserveResources throws NotSupportedException.
-            For Each ToneTest As Reflection.FieldInfo In _App.GetType.GetFields(Reflection.BindingFlags.Instance + _
+            For Each Field As Reflection.FieldInfo In _App.GetType.GetFields(Reflection.BindingFlags.Instance + _
                 Reflection.BindingFlags.Public + _
                 Reflection.BindingFlags.NonPublic)
 
-                Dim Tone As ToneGenerator = TryCast(ToneTest.GetValue(_App), ToneGenerator)
+                Dim Tone As ToneGenerator = TryCast(Field.GetValue(_App), ToneGenerator)
                 If Tone Is Nothing Then Continue For
                 ' SpecialPurpose is a set of flags, so the FSK bit is tested with And rather than
                 ' with equality.

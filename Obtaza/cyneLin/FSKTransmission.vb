@@ -122,14 +122,14 @@ Namespace cyneLin
                                             ByRef MarkLevel As SignalLevel, ByRef SpaceLevel As SignalLevel)
             ' This splits the level linearly in Vrms, not by power. The mean of mark and space
             ' equals AverageLevel and space / mark = r.
-            Dim POU As Double = CType(AverageLevel.ToVrms, PhysicalMeasure)
+            Dim AverageVrms As Double = CType(AverageLevel.ToVrms, PhysicalMeasure)
             Dim RelativeLevel As Double = Twist.ToAbsolute.Value
             ' Zero or negative r would give a zero or negative level, so it is rejected.
             If RelativeLevel <= 0 Then Throw New ArgumentException("Twist specification must result in an absolute number which is greater than zero")
             ' For example, with a 1 Vrms average and r = 3, mark is 0.5 Vrms and space is 1.5
             ' Vrms. With r = 1 both equal the average.
-            MarkLevel = SignalLevel.InVrms(2 * POU / (RelativeLevel + 1))
-            SpaceLevel = SignalLevel.InVrms(2 * RelativeLevel * POU / (RelativeLevel + 1))
+            MarkLevel = SignalLevel.InVrms(2 * AverageVrms / (RelativeLevel + 1))
+            SpaceLevel = SignalLevel.InVrms(2 * RelativeLevel * AverageVrms / (RelativeLevel + 1))
         End Sub
 
         ''' <summary>Returns the FSK Mark Frequency used for the specified Caller ID Standard FSK transmission.  The Mark Frequency refers to the lower of two frequencies that 

@@ -31,8 +31,7 @@ Namespace cyneLin
         Public Shared Function ButterworthHighAndLowPass(HPFCorner As Frequency, LPFCorner As Frequency) As IFilter
             ' The high-pass filter comes first, then the low-pass. The bank's Name lists them in
             ' this order, and its Order adds up to 8.
-            Dim Filters As IFilter() = {ButterworthHighPass(HPFCorner), ButterworthLowPass(LPFCorner)}
-            Return New FilterBank(Filters)
+            Return New FilterBank(ButterworthHighPass(HPFCorner), ButterworthLowPass(LPFCorner))
         End Function
 
         ''' <summary>
@@ -50,8 +49,7 @@ Namespace cyneLin
         ''' <param name="Center1">The first filter's center frequency</param>
         ''' <param name="Center2">The second filter's center frequency</param>
         Public Shared Function DualNotch(Center1 As Frequency, Center2 As Frequency) As IFilter
-            Dim Filters As IFilter() = {Notch(Center1), Notch(Center2)}
-            Return New FilterBank(Filters)
+            Return New FilterBank(Notch(Center1), Notch(Center2))
         End Function
 
         ''' <summary>

@@ -17,7 +17,7 @@ Namespace cyneLin
 
             'Attempt to find out what bootloader this is (immediately after connecting to it. and REALLY
             'quickly, since with most kernels, this is all we'll get to play)
-            Dim Result As String = Send("CGMD", "", False, "Query Bootloader Model#", True, Nothing, False)
+            Send("CGMD", "", False, "Query Bootloader Model#", True, Nothing, False)
             ' Info is captured once at open time. A value of -1 means that query got an empty or
             ' non-numeric reply, and Connect treats that as a failure.
             _Info = New HALBootloaderInfo(ModelNumber(), Revision())

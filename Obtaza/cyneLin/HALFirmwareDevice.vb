@@ -357,7 +357,7 @@ Namespace cyneLin
             MyBase.ChangeBaudRate(NewBaud)
             ' This is the first exchange at the new rate. The heartbeat is restarted only if it
             ' was running before the change.
-            Dim Fold As String = Me.Send("?HS1", "", False, "Query Device after baud change", False, Nothing, False)
+            Me.Send("?HS1", "", False, "Query Device after baud change", False, Nothing, False)
             If Hb Then StartHeartBeat()
         End Sub
 
@@ -856,8 +856,8 @@ Namespace cyneLin
                             If U.IsPartiallyLoaded Then .FullyLoad(U)
 
                             With U
-                                Dim USerial As String = .ItemValue(1, "")
-                                Dim FlashUnitID As UnitID = New UnitID(USerial)
+                                Dim UnitIDText As String = .ItemValue(1, "")
+                                Dim FlashUnitID As UnitID = New UnitID(UnitIDText)
                                 If Not FlashUnitID.IsValid Then Exit Try
                                 If FlashUnitID <> _Info.UnitID Then Exit Try
                                 _Info.Options = U.ItemValue(5, "none")
@@ -1097,16 +1097,16 @@ Namespace cyneLin
                 'If we are not given a strong object type then search all of them
                 If compatType Is Nothing Then
                     ' first get all of the types that are in the base class
-                    Dim assem As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
-                    Dim lassemtypes() As System.Type = assem.GetTypes
+                    Dim ProgramAssembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
+                    Dim AssemblyTypes() As System.Type = ProgramAssembly.GetTypes
 
                     ' now process each type within the executing assembly. Look for classes that inherit from the halbase
                     ' class and also have the halApplicationAttribute set.
-                    For Each testt As System.Type In lassemtypes
+                    For Each CandidateType As System.Type In AssemblyTypes
                         ' The first matching type in the order GetTypes returns wins, so two
                         ' classes that accept the same model, application and version make the
                         ' choice depend on that order.
-                        If DoesObjectTypeSupportApplication(testt, DeviceModel, SoftwareVersion, ApplicationNumber, Nothing) Then compatType = testt : Exit For
+                        If DoesObjectTypeSupportApplication(CandidateType, DeviceModel, SoftwareVersion, ApplicationNumber, Nothing) Then compatType = CandidateType : Exit For
                     Next
                 End If
 
@@ -1146,11 +1146,10 @@ Namespace cyneLin
         ''' <returns></returns>
         ''' <remarks></remarks>
         Private Shared Function DoesObjectTypeSupportApplication(ByVal ObjectType As Type, ByVal Model As String, SoftVersion As Version, AppNumber As Integer, Optional ByRef FailureReason As Exception = Nothing) As Boolean
-            Dim T As Type = ObjectType
             Dim versionMsg As String = Model & " [Application " & AppNumber & ", Software Version " & SoftVersion & "]"
 
             'Make sure it is a valid type.
-            If (T.IsClass = False OrElse T.IsAbstract = True OrElse Not T.IsSubclassOf(GetType(HALFirmwareDevice))) Then
+            If (ObjectType.IsClass = False OrElse ObjectType.IsAbstract = True OrElse Not ObjectType.IsSubclassOf(GetType(HALFirmwareDevice))) Then
                 FailureReason = New NotSupportedException("The class " & ObjectType.Name & " is not a valid subclass of HALApplication and cannot support device communcations")
                 Return False
             End If
@@ -1159,7 +1158,7 @@ Namespace cyneLin
             'Make sure the type supports the correct device model
             Dim ModelFound As Boolean = False
             ' Only the first DeviceModelAttribute, inherited ones included, decides the model.
-            For Each att As Object In T.GetCustomAttributes(True)
+            For Each att As Object In ObjectType.GetCustomAttributes(True)
                 Dim mo As DeviceModelAttribute = TryCast(att, DeviceModelAttribute)
                 If Not mo Is Nothing Then
                     If mo.Model.Name <> Model Then FailureReason = New NotSupportedException(ObjectType.Name & " supports " & mo.Model.Name & " devices which is not the type of device found " & versionMsg) : Return False
@@ -1172,7 +1171,7 @@ Namespace cyneLin
             If (ModelFound) Then
 
                 'We have a supported model. Now find a class in the list of supported models that matches the correct typ.
-                For Each att As Object In T.GetCustomAttributes(True)
+                For Each att As Object In ObjectType.GetCustomAttributes(True)
                     Dim mo As HalApplicationAttribute = TryCast(att, HalApplicationAttribute)
 
                     If Not mo Is Nothing Then

@@ -81,8 +81,8 @@ Friend Class NotificationConstructor
     ''' bytes have arrived. SortedList.Add throws if RefNum is already pending.
     ''' </summary>
     Public Sub FSKMessage(ByVal RefNum As Integer, ByVal StartTime As Double, ByVal StopTime As Double, ByVal MarkIndex As Integer, ByVal ByteCount As Integer)
-        Dim stopStamp As TimeStamp = _Time.DeviceTimerToTimeStamp(Convert.ToDouble(StopTime))
-        Dim startStamp As TimeStamp = _Time.DeviceTimerToTimeStamp(Convert.ToDouble(StartTime))
+        Dim stopStamp As TimeStamp = _Time.DeviceTimerToTimeStamp(StopTime)
+        Dim startStamp As TimeStamp = _Time.DeviceTimerToTimeStamp(StartTime)
         _FSKPending.Add(RefNum, New PendingFSKMessage(RefNum, startStamp, stopStamp, MarkIndex, ByteCount))
     End Sub
 

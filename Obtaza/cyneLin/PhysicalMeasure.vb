@@ -127,7 +127,7 @@ Public MustInherit Class PhysicalMeasure
     Private Function ToSingle(ByVal provider As System.IFormatProvider) As Single Implements System.IConvertible.ToSingle
     End Function
 
-    Private Function ToString1(ByVal provider As System.IFormatProvider) As String Implements System.IConvertible.ToString
+    Private Function IConvertible_ToString(ByVal provider As System.IFormatProvider) As String Implements System.IConvertible.ToString
         ' Gives the same text as ToString, but throws when _Value is Nothing where ToString
         ' returns "".
         Return _Value.ToString

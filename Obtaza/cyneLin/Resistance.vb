@@ -63,7 +63,7 @@ Public Class Resistance
         Return New ComplexNumber(Value, 0)
     End Function
 
-    Private Function GetImpedance1(ByVal Freq As Frequency) As ComplexNumber Implements IImpedance.GetImpedance
+    Private Function IImpedance_GetImpedance(ByVal Freq As Frequency) As ComplexNumber Implements IImpedance.GetImpedance
         Return GetImpedance(Freq)
     End Function
 

@@ -59,7 +59,7 @@ Namespace cyneLin
             StopGenerator()
         End Sub
         '
-        Private _Pattern As Boolean = False
+        Private _IsPatternActive As Boolean = False
         '
         Private Sub NotificationDelivery(ByVal Notification As Notification) Implements INotificationRecipient.NotificationDelivery
             Dim ANotification = TryCast(Notification, ActionNotification)
@@ -68,7 +68,7 @@ Namespace cyneLin
             End If
             ' These notifications only matter while a cadence started here is running. All other
             ' notifications, and every non-action notification, are ignored.
-            If _Pattern Then
+            If _IsPatternActive Then
                 Select Case ANotification.Action
                     ' For a pattern, Generate leaves the state at Pending_Transmission. Only this
                     ' notification moves it to Active, and the finished notification returns it to
@@ -97,7 +97,7 @@ Namespace cyneLin
             If value > _Capabilities.RingLevelMaximum Then
                 Throw New ArgumentToHighException("Ring generator level ", value, _Capabilities.RingLevelMaximum)
             End If
-            If CType(value, SignalLevel).ToVrms.Value < 0 Then
+            If value.ToVrms.Value < 0 Then
                 Throw New System.ArgumentException(" Ring generator level  must be non-negative")
             End If
         End Sub
@@ -251,7 +251,7 @@ Namespace cyneLin
             If Not Pattern Is Nothing Then
                 ' AtTime is only used on the pattern path. Continuous ringing starts when the
                 ' queued Enable is released.
-                _Pattern = True
+                _IsPatternActive = True
                 ' The state stays pending until the pattern generator reports that it started;
                 ' it is set first, as that report can arrive before the start call returns.
                 _State = SignalGeneratorState.Pending_Transmission
@@ -263,7 +263,7 @@ Namespace cyneLin
                     .HopSet("Ring.Phase", True) = StartingPhase.ValueInDegrees
                     .Release()
                 End With
-                _Pattern = False
+                _IsPatternActive = False
                 _State = SignalGeneratorState.Active
             End If
         End Sub
@@ -291,7 +291,7 @@ Namespace cyneLin
             ' A running pattern is only asked to stop, and the state turns Inactive when the
             ' pattern generator reports it finished. Otherwise Enable is cleared and the state
             ' changes at once.
-            If _Pattern AndAlso Not _RingApp Is Nothing Then
+            If _IsPatternActive AndAlso Not _RingApp Is Nothing Then
                 _RingApp.StopRingingPattern()
             Else
                 _App.HopSet("Ring.Enable") = False

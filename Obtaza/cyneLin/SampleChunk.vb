@@ -5,24 +5,24 @@ Namespace cyneLin
 Friend Class SampleChunk
 
     Private _Samples() As Double = {}
-    Private _StreamInfo As SampleFormatInfo
+    Private _Format As SampleFormatInfo
 
     Friend Sub New(ByVal Format As SampleFormatInfo)
-        _StreamInfo = Format
+        _Format = Format
     End Sub
 
     ''' <summary>
     ''' Copies the caller's array. The Samples property instead shares its array by reference.
     ''' </summary>
     Friend Sub New(ByVal Format As SampleFormatInfo, ByVal Samples() As Double)
-        _StreamInfo = Format
+        _Format = Format
         ReDim _Samples(Samples.Length - 1)
         Samples.CopyTo(_Samples, 0)
     End Sub
 
     Public ReadOnly Property SampleFormat() As SampleFormatInfo
         Get
-            Return _StreamInfo
+            Return _Format
         End Get
     End Property
 

@@ -55,7 +55,7 @@ Namespace cyneLin
                 If Not IsValidFormat(Serial) Then
                     _Number = -1
                 Else
-                    _Number = CInt(Integer.Parse(Serial.Substring(2), System.Globalization.CultureInfo.InvariantCulture))
+                    _Number = Integer.Parse(Serial.Substring(2), System.Globalization.CultureInfo.InvariantCulture)
                 End If
             End If
         End Sub

@@ -29,8 +29,7 @@ Namespace cyneLin
         Private Shared Function CreateSDMFMessage(Type As MessageType, Contents As String) As SDMFCallerIDData
             ' Contents are not checked here. The SDMF constructor parses them and records any
             ' problems on the message.
-            Dim NewMessage As New SDMFCallerIDData(Type, Contents)
-            Return NewMessage
+            Return New SDMFCallerIDData(Type, Contents)
         End Function
 
         ''' <summary>
@@ -231,8 +230,7 @@ Namespace cyneLin
         End Function
 
         Private Shared Function CreateMDMFMessage(Type As MessageType, ParamArray Parameters() As MDMFParameter) As MDMFCallerIDData
-            Dim NewMDMFMessage As New MDMFCallerIDData(Type, Parameters)
-            Return NewMDMFMessage
+            Return New MDMFCallerIDData(Type, Parameters)
         End Function
 
         ''' <summary>

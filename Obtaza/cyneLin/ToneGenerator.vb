@@ -321,7 +321,6 @@ Namespace cyneLin
             ' A Nothing argument leaves that setting untouched. The shape is written before level
             ' and frequency are checked, so a range failure on either comes after the shape write.
             ' With Queue False, everything is sent by the Release at the end.
-            Dim App = _App
             If Not Shape Is Nothing Then
                 If Shape Is Waveshape.Sinusoiodal Then
                     _App.HopSet(ResourceName & ".WaveShape", Queue) = 0
@@ -345,14 +344,14 @@ Namespace cyneLin
             End If
             If Not Level Is Nothing Then
                 CheckLevel(Level)
-                App.HopSet(ResourceName & ".Level", Queue) = Level.ToVrms.Value
+                _App.HopSet(ResourceName & ".Level", Queue) = Level.ToVrms.Value
             End If
             If Not Freq Is Nothing Then
                 CheckFrequency(Freq)
-                App.HopSet(ResourceName & ".Freq", Queue) = Freq.Value
+                _App.HopSet(ResourceName & ".Freq", Queue) = Freq.Value
             End If
             If Not Queue Then
-                App.Release()
+                _App.Release()
             End If
         End Sub
         '
@@ -499,7 +498,7 @@ Namespace cyneLin
                 If value > _Capabilities.ToneLevelMaximum Then
                     Throw New ArgumentToHighException("Tone generator level ", value, _Capabilities.ToneLevelMaximum)
                 End If
-                If CType(value, SignalLevel).ToVrms.Value < 0 Then
+                If value.ToVrms.Value < 0 Then
                     Throw New System.ArgumentException("Tone generator level must be non-negative")
                 End If
             End With

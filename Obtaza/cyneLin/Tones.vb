@@ -488,13 +488,10 @@ Namespace cyneLin
         End Sub
 
         Private Shared Function CalculateTwist(ByVal Denominator As Frequency, ByVal Numerator As Frequency, ByVal TotalLevel As SignalLevel, ByVal Twist As UnitlessQuantity) As Tone()
-            Dim NL As SignalLevel = Nothing
-            Dim DL As SignalLevel = Nothing
-            ' The local names are crossed on purpose. DL receives the numerator level and NL the
-            ' denominator level, so the low frequency gets the denominator level and the high
-            ' frequency the numerator level.
-            CalculateTwist(TotalLevel, Twist, DL, NL)
-            Return {New Tone(NL, Denominator), New Tone(DL, Numerator)}
+            Dim DenominatorLevel As SignalLevel = Nothing
+            Dim NumeratorLevel As SignalLevel = Nothing
+            CalculateTwist(TotalLevel, Twist, NumeratorLevel, DenominatorLevel)
+            Return {New Tone(DenominatorLevel, Denominator), New Tone(NumeratorLevel, Numerator)}
         End Function
 
         Public ReadOnly Property LowTone() As Tone

@@ -304,12 +304,12 @@ Namespace cyneLin
 
             Private Shared Function ErrorMessage(ByVal Code As Integer) As String
                 Select Case Code
-                    Case 1 : Return "An unexecpted problem occured during USB communications: Invalid handle. Please contact technical support with this exception information"
-                    Case 2 : Return "The USB device specified could not be found. The USB device may have been removed since the descriptor was created."
-                    Case 3 : Return "The USB device is not open"
-                    Case 4 : Return "USB communications were unexpected halted. The USB connector may have been disconnected or the instrument power may have been turned off."
-                    Case 5 : Return "An unexecpted problem occured during USB communications:Insufficient resources"
-                    Case 6 : Return "An unexecpted problem occured during USB communications:Invalid parameter detected. Please contact technical support with this exception information"
+                    Case FTDI_Error_Code.Invalid_Handle : Return "An unexecpted problem occured during USB communications: Invalid handle. Please contact technical support with this exception information"
+                    Case FTDI_Error_Code.Device_Not_Found : Return "The USB device specified could not be found. The USB device may have been removed since the descriptor was created."
+                    Case FTDI_Error_Code.Device_Not_Open : Return "The USB device is not open"
+                    Case FTDI_Error_Code.IO_Error : Return "USB communications were unexpected halted. The USB connector may have been disconnected or the instrument power may have been turned off."
+                    Case FTDI_Error_Code.Insufficient_Resources : Return "An unexecpted problem occured during USB communications:Insufficient resources"
+                    Case FTDI_Error_Code.Invalid_Parameter : Return "An unexecpted problem occured during USB communications:Invalid parameter detected. Please contact technical support with this exception information"
                     Case Else
                         ' Fallback for codes without specific text: the matching enum name with
                         ' underscores turned into spaces. Codes 1 to 6 never reach this.

@@ -67,7 +67,7 @@ Public Class WaveSampleWriter
 
             'Update file for each channel 
             With Frame
-                Dim CCount As Integer = .SampleCount
+                Dim Samples As Integer = .SampleCount
                 Dim out As New List(Of Array)
                 For i As Integer = 0 To .ChannelCount - 1
                     Dim s As SampleChunk = .Channel(i)
@@ -75,9 +75,9 @@ Public Class WaveSampleWriter
                     ' Each channel is copied into a new array sized by the frame's count, so
                     ' scaling leaves the frame's samples unchanged. A channel longer than the
                     ' first one throws here.
-                    Dim chanout(CCount - 1) As Double
+                    Dim chanout(Samples - 1) As Double
                     s.Samples.CopyTo(chanout, 0)
-                    For x = 0 To CCount - 1
+                    For x = 0 To Samples - 1
                         chanout(x) *= scaleFactor
                     Next
 
