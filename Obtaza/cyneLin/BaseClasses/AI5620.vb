@@ -109,7 +109,7 @@ Namespace cyneLin.BaseClasses
     End Sub
   End Class
 
-  Friend Class AI5620_PrimayApplicationInfo
+  Friend Class AI5620_PrimaryApplicationInfo
     Inherits HalApplicationInfo
 
     Friend Sub New()
@@ -120,7 +120,7 @@ Namespace cyneLin.BaseClasses
     Inherits HalApplicationAttribute
 
     Public Sub New(Optional ByVal MinimumSoftwareVersion As String = Nothing, Optional ByVal MaximumSoftwareVersion As String = Nothing)
-      MyBase.New(New AI5620_PrimayApplicationInfo, MinimumSoftwareVersion, MaximumSoftwareVersion)
+      MyBase.New(New AI5620_PrimaryApplicationInfo, MinimumSoftwareVersion, MaximumSoftwareVersion)
     End Sub
   End Class
 End Namespace

@@ -98,7 +98,6 @@ Namespace cyneLin.BaseClasses
                 ' drops them before any sub-channel handler exists to parse them.
                 System.Threading.Thread.Sleep(250)
                 .FlushReceiver()
-                Dim dee As Boolean = .HasShutupBeenSent
 
                 ' Setup all of the sub-channels that we can use
 

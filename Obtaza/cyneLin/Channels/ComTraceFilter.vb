@@ -96,7 +96,7 @@ Friend Class ComTraceFilter
     ''' Trace changes are passed on as changes of this filter; Change drops the original sender and
     ''' args.
     ''' </summary>
-    Private Sub Something_Changed(ByVal Sender As Object, ByVal E As EventArgs) Handles _Trace.Changed
+    Private Sub Trace_Changed(ByVal Sender As Object, ByVal E As EventArgs) Handles _Trace.Changed
         Change(Sender, E)
     End Sub
 #End Region
@@ -104,7 +104,7 @@ Friend Class ComTraceFilter
     '**** construction -
     '****
     Public Sub New(ByVal Trace As CommunicationTrace)
-        ' Assigning the WithEvents field subscribes Something_Changed to this trace.
+        ' Assigning the WithEvents field subscribes Trace_Changed to this trace.
         _Trace = Trace
     End Sub
 

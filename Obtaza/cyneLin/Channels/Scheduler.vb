@@ -203,12 +203,11 @@ Namespace cyneLin.Channels
         Implements IScheduler
         Private _Groups As New SortedList(Of Integer, RoundRobinDeadlineScheduler)
         Public Sub Add(ByVal DataSource As IScheduleable) Implements IScheduler.Add
-            Dim d = _Groups
             Dim s As RoundRobinDeadlineScheduler = Nothing
             ' A group is created for the first source of each priority.
-            If Not d.TryGetValue(DataSource.Priority, s) Then
+            If Not _Groups.TryGetValue(DataSource.Priority, s) Then
                 s = New RoundRobinDeadlineScheduler
-                d.Add(DataSource.Priority, s)
+                _Groups.Add(DataSource.Priority, s)
             End If
             s.Add(DataSource)
         End Sub
@@ -216,23 +215,21 @@ Namespace cyneLin.Channels
         ''' Removes the source from every group, whatever its current Priority.
         ''' </summary>
         Public Sub Remove(ByVal DataSource As IScheduleable) Implements IScheduler.Remove
-            Dim d = _Groups
             Dim i As Integer = 0
-            While i < d.Count
-                Dim s As RoundRobinDeadlineScheduler = d.Values(i)
+            While i < _Groups.Count
+                Dim s As RoundRobinDeadlineScheduler = _Groups.Values(i)
                 s.Remove(DataSource)
-                If d.Values.Count <= 0 Then
-                    d.RemoveAt(i)
+                If _Groups.Values.Count <= 0 Then
+                    _Groups.RemoveAt(i)
                 Else
                     i += 1
                 End If
             End While
         End Sub
         Public Function GetNextScheduled() As Communication Implements IScheduler.GetNextScheduled
-            Dim d = _Groups
             ' Highest key first. The first group that yields a communication ends the search.
-            For i As Integer = d.Count - 1 To 0 Step -1
-                Dim c = d.Values(i).GetNextScheduled
+            For i As Integer = _Groups.Count - 1 To 0 Step -1
+                Dim c = _Groups.Values(i).GetNextScheduled
                 If c IsNot Nothing Then Return c
             Next
             Return Nothing

@@ -55,7 +55,7 @@ Namespace cyneLin.Channels
             Dim P = _TXQ.DeQueue
             ' An empty queue yields Nothing, which the schedulers read as no data.
             If P Is Nothing Then Return Nothing
-            Return CType(P, Packet)
+            Return P
         End Function
         Friend ReadOnly Property HasDataToSend As Boolean Implements IScheduleable.HasDataToSend
             Get

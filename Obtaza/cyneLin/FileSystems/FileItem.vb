@@ -210,11 +210,11 @@ Friend MustInherit Class FileItem
         ' These Case values must follow eItemType. New items get empty or zero values, and a float
         ' starts as "0". An unknown type throws instead of returning Nothing.
         Select Case [Type]
-            Case 4 : Return New ItemBigString(Number, "")
-            Case 5 : Return New ItemBinary(Number)
-            Case 2 : Return New ItemFloat(Number, "0")
-            Case 1 : Return New ItemInteger(Number, 0)
-            Case 3 : Return New ItemString(Number, "")
+            Case eItemType.BigStringItem : Return New ItemBigString(Number, "")
+            Case eItemType.BinaryItem : Return New ItemBinary(Number)
+            Case eItemType.FloatItem : Return New ItemFloat(Number, "0")
+            Case eItemType.IntegerItem : Return New ItemInteger(Number, 0)
+            Case eItemType.StringItem : Return New ItemString(Number, "")
             Case Else : Throw New NotSupportedException("Unsupported flash item type " & [Type])
         End Select
     End Function

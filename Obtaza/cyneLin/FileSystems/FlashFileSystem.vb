@@ -146,7 +146,7 @@ Friend Class FlashFileSystem
             End If
             Dim Index As Int32
             If FileCount > 0 Then
-                Bytes = _GetData(_DirBaseAddr + 4, FileCount * 16, "Read Directory", False)
+                Bytes = _GetData(_DirBaseAddr + 4, FileCount * DirectoryEntry.SizeInBytes, "Read Directory", False)
                 Dim ArrayIndex As Int32 = 0
                 For Index = 0 To FileCount - 1
                     ' The fourth Int32 of each 16-byte entry is not read.
@@ -154,7 +154,7 @@ Friend Class FlashFileSystem
                     ' DirectoryTable is keyed by offset, so two entries with the same offset make
                     ' the add throw, which surfaces as the FileSystemException below.
                     _Directory.Add(DEntry)
-                    ArrayIndex += 16 ' 4 bytes ID, 4 bytes offset, 4bytes FileLength, 4 bytes extra
+                    ArrayIndex += DirectoryEntry.SizeInBytes ' 4 bytes ID, 4 bytes offset, 4bytes FileLength, 4 bytes extra
                 Next
             End If
             'This code section is a bit thorough but of questionable usefulness -- basically we are checking the directory for blatant errors here
@@ -270,25 +270,22 @@ Friend Class FlashFileSystem
                 Dim Index As Int32
                 For Index = 0 To NumItems - 1
                     FileBytes = _GetDataCache(Dir.FileOffset + StartPos, 12, "Read File Item", False)
-                    Dim ItemID As Int32 = BitConverter.ToInt32(FileBytes, 0)
-                    Dim ItemNumber As Int32 = BitConverter.ToInt32(FileBytes, 4)
+                    Dim ItemNumber As Int32 = BitConverter.ToInt32(FileBytes, 0)
+                    Dim ItemType As Int32 = BitConverter.ToInt32(FileBytes, 4)
                     Dim ItemLength As Int32 = BitConverter.ToInt32(FileBytes, 8)
                     StartPos += 12
                     ' An item longer than its whole file, less its header, marks corruption;
                     ' returning Nothing leaves this file out of both lists.
                     If ItemLength <= 0 Or ItemLength + 12 > Dir.FileLength Then
-                        Corrupted("File Item with ID=" & ItemID & " has invalid file length " & ItemLength)
+                        Corrupted("File Item with ID=" & ItemNumber & " has invalid file length " & ItemLength)
                         Return Nothing
                     End If
                     'Now we must create the item... This works by looking up the item corresponding to the item ID
                     Dim NewItem As FileItem
                     Try
-                        ' Create takes the type first, so the second header Int32 (ItemNumber) is
-                        ' the item type and the first (ItemID) the item number; FullyLoad reads
-                        ' the header the same way.
-                        NewItem = FileItem.Create(ItemNumber, ItemID)
+                        NewItem = FileItem.Create(ItemType, ItemNumber)
                     Catch ex As Exception
-                        Corrupted("Cannot create flash file item for item " & ItemID & ":" & ex.Message)
+                        Corrupted("Cannot create flash file item for item " & ItemNumber & ":" & ex.Message)
                         Return Nothing
                     End Try
                     ' With partial loading, items over 100 bytes keep only their first 100 bytes
@@ -325,7 +322,7 @@ Friend Class FlashFileSystem
             ' Only the used part is written: 3 files give 4 + 3 * 16 = 52 bytes, and the fourth
             ' Int32 of each entry stays 0. Older entries beyond the count stay in flash but are
             ' never read, because the count bounds the read.
-            Dim DirBytes(4 + NumFiles * 16 - 1) As Byte 'directory table is an Int32 + max of 127 entries of each 16 bytes
+            Dim DirBytes(4 + NumFiles * DirectoryEntry.SizeInBytes - 1) As Byte 'directory table is an Int32 + max of 127 entries of each 16 bytes
             Dim I() As Byte = BitConverter.GetBytes(NumFiles)
             I.CopyTo(DirBytes, 0)
             With _Directory
@@ -340,7 +337,7 @@ Friend Class FlashFileSystem
                             I.CopyTo(DirBytes, ByteIndex + 4)
                             I = BitConverter.GetBytes(.FileLength)
                             I.CopyTo(DirBytes, ByteIndex + 8)
-                            ByteIndex += 16 '4 bytes ID, 4 bytes offset, 4bytes FileLength, 4 bytes extra
+                            ByteIndex += DirectoryEntry.SizeInBytes '4 bytes ID, 4 bytes offset, 4bytes FileLength, 4 bytes extra
                         End With
                     Next
                 End If
@@ -397,18 +394,18 @@ Friend Class FlashFileSystem
             If NumItems > 0 Then
                 For Index = 0 To NumItems - 1
                     Bytes = _GetDataCache(dirEntry.FileOffset + StartPos, 12, "Reload file " & ffTarget.FileID.ID)
-                    Dim ItemID As Int32 = BitConverter.ToInt32(Bytes, 0)
-                    Dim ItemNumber As Int32 = BitConverter.ToInt32(Bytes, 4)
+                    Dim ItemNumber As Int32 = BitConverter.ToInt32(Bytes, 0)
+                    Dim ItemType As Int32 = BitConverter.ToInt32(Bytes, 4)
                     Dim ItemLength As Int32 = BitConverter.ToInt32(Bytes, 8)
                     StartPos += 12
                     If ItemLength <= 0 Or ItemLength + 12 > dirEntry.FileLength Then
-                        Corrupted("File with ID=" & ItemID & " has invalid file length " & ItemLength)
+                        Corrupted("File with ID=" & ItemNumber & " has invalid file length " & ItemLength)
                         Exit Sub
                     End If
-                    Dim itmTarget As FileItem = ffTarget.ItemByNumber(ItemID)
+                    Dim itmTarget As FileItem = ffTarget.ItemByNumber(ItemNumber)
                     ' Only items still partial and of the same type are replaced; fully loaded
                     ' items keep any in-memory edits.
-                    If itmTarget IsNot Nothing AndAlso itmTarget.IsPartiallyLoaded AndAlso CInt(itmTarget.ItemType) = ItemNumber Then
+                    If itmTarget IsNot Nothing AndAlso itmTarget.IsPartiallyLoaded AndAlso CInt(itmTarget.ItemType) = ItemType Then
                         'Only reload those items that are partially loaded and have the right type
                         Bytes = _GetDataCache(dirEntry.FileOffset + StartPos, ItemLength, "Reload file " & ffTarget.FileID.ID)
                         itmTarget.LoadData(Bytes, ItemLength, False)
@@ -678,7 +675,7 @@ Friend Class FlashFileSystem
     ''' </summary>
     Protected Function _GetDataCache(ByVal FlashAddress As Int32, ByVal Count As Int32, ByVal HighLevelOperation As String, Optional ByVal ForceReload As Boolean = False) As Byte()
         Try
-            Dim LittleDebug As Int32 = 0
+            Dim ReadLength As Int32 = 0
             Dim returnVal() As Byte = {} 'Initialize a dummy value
             If Count <= 0 Then Return returnVal
 
@@ -692,12 +689,12 @@ Friend Class FlashFileSystem
             'We did not find it in the cache.
 
             'Round the transfer length up to a multiple of the transfer size
-            LittleDebug = Count
+            ReadLength = Count
             ' A miss reads the request rounded up to a multiple of 128 bytes. A 12-byte item
             ' header read fetches 128 bytes, so the next header or a small item usually comes from
             ' memory.
-            If LittleDebug Mod _MaxTransferSize <> 0 Then LittleDebug = (LittleDebug \ _MaxTransferSize + 1) * _MaxTransferSize
-            _CacheData = _GetData(FlashAddress, LittleDebug, HighLevelOperation, ForceReload)
+            If ReadLength Mod _MaxTransferSize <> 0 Then ReadLength = (ReadLength \ _MaxTransferSize + 1) * _MaxTransferSize
+            _CacheData = _GetData(FlashAddress, ReadLength, HighLevelOperation, ForceReload)
             ' The window always starts at the requested address, so the copy below starts at index
             ' 0.
             _CacheFlashAddress = FlashAddress
@@ -1616,12 +1613,12 @@ Friend MustInherit Class FlashFile
     End Function
 
     ''' <summary>
-    ''' Imports an Intel Hex X file as an application file and returns the file.
+    ''' Imports a Tektronix Extended Hex (.x) file as an application file and returns the file.
     ''' </summary>
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Shared Function LoadXFile(ByVal XFileName As String, ByVal ApplicationNumber As Int32) As FlashFile 'Application exports are always unique to obtaza as a file
-        'Basically the format of an Intel Hex X file (which is nothing but plain text) is as follows
+        'Basically the format of a Tektronix Extended Hex (.x) file (which is nothing but plain text) is as follows
         '"Length in HEX" "Address in hex" "3 = start address for code, 0 = data, 8 = end address for code, 6 = Segment start address" bytes
         'The address portion of the file is completely thrown away -- obtaza's DSP layout strategy is guaranteed to give a solid hex image only
         'if converted using offset 0 and overlaying everything from every page. Every single code file meant to run on an ADI SHARC uses that strategy

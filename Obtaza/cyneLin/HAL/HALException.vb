@@ -72,12 +72,12 @@ Namespace cyneLin.HAL
                 ' mismatch on set. Categories with no case, such as 14, fall to the unknown
                 ' message with the full number.
                 Select Case Int(Me.Number / 10000)
-                    Case 10 : Return "Invalid HOP number " & PropertyNumber & " in set command"
-                    Case 12 : Return "Cannot write to readonly HOP property " & PropertyNumber
-                    Case 13 : Return "Data type mismatch when setting HOP property " & PropertyNumber
-                    Case 15 : Return "Invalid HOP number " & PropertyNumber & " in get command"
-                    Case 17 : Return "Cannot read from writeonly HOP property " & PropertyNumber
-                    Case 18 : Return "Data type mismatch when getting HOP property " & PropertyNumber
+                    Case ErrCode.SetInvalidHopNumber : Return "Invalid HOP number " & PropertyNumber & " in set command"
+                    Case ErrCode.SetReadonly : Return "Cannot write to readonly HOP property " & PropertyNumber
+                    Case ErrCode.SetDataMismatch : Return "Data type mismatch when setting HOP property " & PropertyNumber
+                    Case ErrCode.GetInvalidHopNumber : Return "Invalid HOP number " & PropertyNumber & " in get command"
+                    Case ErrCode.GetWriteonly : Return "Cannot read from writeonly HOP property " & PropertyNumber
+                    Case ErrCode.GetDataMismatch : Return "Data type mismatch when getting HOP property " & PropertyNumber
                     Case Else : Return "Unknown HOP property error " & Me.Number
                 End Select
             End Get
@@ -104,19 +104,19 @@ Namespace cyneLin.HAL
             Get
                 ' Unlisted codes still report their number so they can be traced.
                 Select Case Me.Number
-                    Case 1000 : Return "Program counter exceed program length (no program end command detected)"
-                    Case 1001 : Return "Unknown program command or bad command syntax"
-                    Case 1002 : Return "Reference data type mismatch.  Using string where numeric is needed, or using numeric where string is needed."
-                    Case 1003 : Return "Specified label is an illegal value"
-                    Case 1004 : Return "Can’t find the specified label in the program"
-                    Case 1005 : Return "VTP stack underflow (no data to pop)"
-                    Case 1006 : Return "VTP stack overflow (no room to push)"
-                    Case 1007 : Return "Data type mismatch with data popped from stack"
-                    Case 1008 : Return "Bad return program address popped from the stack"
-                    Case 1009 : Return "Illegal VTP number specified with task control commands"
-                    Case 1010 : Return "Invalid interrupt mask defined with EW command."
-                    Case 1011 : Return "Invalid reference specified"
-                    Case 1012 : Return "Bad operand value specified."
+                    Case ErrCode.ProgramCounterOverrun : Return "Program counter exceed program length (no program end command detected)"
+                    Case ErrCode.UknownProgramCommand : Return "Unknown program command or bad command syntax"
+                    Case ErrCode.ReferenceDataTypeMismatch : Return "Reference data type mismatch.  Using string where numeric is needed, or using numeric where string is needed."
+                    Case ErrCode.IllegalLabel : Return "Specified label is an illegal value"
+                    Case ErrCode.LabelNotFound : Return "Can’t find the specified label in the program"
+                    Case ErrCode.StackUnderflow : Return "VTP stack underflow (no data to pop)"
+                    Case ErrCode.StackOverflow : Return "VTP stack overflow (no room to push)"
+                    Case ErrCode.StackDataMismatch : Return "Data type mismatch with data popped from stack"
+                    Case ErrCode.StackBadReturnAddress : Return "Bad return program address popped from the stack"
+                    Case ErrCode.IllegalVTPNumberSpecified : Return "Illegal VTP number specified with task control commands"
+                    Case ErrCode.InvalidInterruptMask : Return "Invalid interrupt mask defined with EW command."
+                    Case ErrCode.InvalidReference : Return "Invalid reference specified"
+                    Case ErrCode.BadOperandValue : Return "Bad operand value specified."
                     Case Else : Return "Uknown VTP error [" & Me.Number & "]"
                 End Select
             End Get
@@ -149,11 +149,11 @@ Namespace cyneLin.HAL
         Public Overrides ReadOnly Property Message() As String
             Get
                 Select Case Me.Number
-                    Case 501 : Return "Invalid reference location (must be either H,G,V, or I)"
-                    Case 502 : Return "Invalid reference data type specified"
-                    Case 503 : Return "Invalid encoded reference (internal reference coding error)"
-                    Case 504 : Return "Invalid global/local data register location specified"
-                    Case 505 : Return "Invalid VTP register number of data type mismatch"
+                    Case ErrCode.InvalidReferenceLocation : Return "Invalid reference location (must be either H,G,V, or I)"
+                    Case ErrCode.InvalidReferenceDataType : Return "Invalid reference data type specified"
+                    Case ErrCode.InvalidEncodedReference : Return "Invalid encoded reference (internal reference coding error)"
+                    Case ErrCode.InvalidDataRegisterLocation : Return "Invalid global/local data register location specified"
+                    Case ErrCode.InvalidVTPNumber : Return "Invalid VTP register number of data type mismatch"
                     Case Else : Return "Unknown HAL reference exception " & Me.Number
                 End Select
             End Get
@@ -178,19 +178,19 @@ Namespace cyneLin.HAL
         Public Overrides ReadOnly Property Message() As String
             Get
                 Select Case Me.Number
-                    Case 100 : Return "Unknown command"
-                    Case 101 : Return "Can’t find the '=' with the '>' (set) command"
-                    Case 102 : Return "No value specified with the '>' (set) command"
-                    Case 110 : Return "Invalid sector specified with the flash commands"
-                    Case 111 : Return "Invalid address specified with the flash commands"
-                    Case 112 : Return "Invalid byte count specified with the flash commands"
-                    Case 113 : Return "No '|' character found with the flash commands"
-                    Case 114 : Return "Invalid data with the flash write command"
-                    Case 115 : Return "Flash device program fail with flash save command"
-                    Case 116 : Return "Flash device erase fail with flash erase command"
-                    Case 120 : Return "Bad VTP number specified with program commands"
-                    Case 121 : Return "Invalid VTP program start command format"
-                    Case 122 : Return "Can’t find file or invalid memory program run command"
+                    Case ErrCode.CommandUnknown : Return "Unknown command"
+                    Case ErrCode.CommandSetNoEquals : Return "Can’t find the '=' with the '>' (set) command"
+                    Case ErrCode.CommandSetNoValue : Return "No value specified with the '>' (set) command"
+                    Case ErrCode.CommandFlashBadSector : Return "Invalid sector specified with the flash commands"
+                    Case ErrCode.CommandFlashBadAddress : Return "Invalid address specified with the flash commands"
+                    Case ErrCode.CommandFlashBadByteCount : Return "Invalid byte count specified with the flash commands"
+                    Case ErrCode.CommandFlashNoPipe : Return "No '|' character found with the flash commands"
+                    Case ErrCode.CommandFlashBadData : Return "Invalid data with the flash write command"
+                    Case ErrCode.CommandFlashFailSave : Return "Flash device program fail with flash save command"
+                    Case ErrCode.CommandFlashFailErase : Return "Flash device erase fail with flash erase command"
+                    Case ErrCode.CommandVTPBadNumber : Return "Bad VTP number specified with program commands"
+                    Case ErrCode.CommandVTPBadCommand : Return "Invalid VTP program start command format"
+                    Case ErrCode.CommandVTPNoFile : Return "Can’t find file or invalid memory program run command"
                     Case Else : Return "Unknown command error [" & Me.Number & "]"
                 End Select
             End Get

@@ -37,7 +37,7 @@ Friend Class HALFirmwareDebugForm
     ''' The tab is sized before the hosted control because the control's size is read from the tab
     ''' page's client area.
     ''' </summary>
-    Private Sub HALApplicationDebugForm_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize, Me.Activated, Me.VisibleChanged
+    Private Sub HALFirmwareDebugForm_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize, Me.Activated, Me.VisibleChanged
 
         With Me.MainTab
             .Left = 0
@@ -57,7 +57,7 @@ Friend Class HALFirmwareDebugForm
 
     End Sub
 
-    Private Sub HALApplicationDebugForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub HALFirmwareDebugForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
     End Sub
 

@@ -19,7 +19,7 @@ Namespace cyneLin.HAL
             ' Keeps a typed reference to the same device handed to the base class, so
             ' firmware-only members can be called without a cast. Dispose sets it to Nothing, so
             ' any forwarding member called after that throws a NullReferenceException.
-            M_D = D
+            _FirmwareDevice = D
         End Sub
 
 #Region " IDisposable Support "
@@ -30,7 +30,7 @@ Namespace cyneLin.HAL
         Protected Overrides Sub Dispose(ByVal disposing As Boolean)
             If Not Me.disposedValue Then
                 If disposing Then
-                    M_D = Nothing
+                    _FirmwareDevice = Nothing
                 End If
             End If
         End Sub
@@ -39,7 +39,7 @@ Namespace cyneLin.HAL
 #End Region
 #Region "Exposed device functions"
 
-        Private M_D As HALFirmwareDevice
+        Private _FirmwareDevice As HALFirmwareDevice
 
         ''' <summary>
         ''' Retrieve a property value - Note the latest active Filesystem value is always returned
@@ -51,7 +51,7 @@ Namespace cyneLin.HAL
         ''' <returns></returns>
         Public Function HopGet(ByVal PropertyName As String, ByVal DefaultValue As String) As String
             ' Blocking form: the device returns DefaultValue when the property has no value.
-            Return M_D.HopGet(PropertyName, DefaultValue)
+            Return _FirmwareDevice.HopGet(PropertyName, DefaultValue)
         End Function
 
         ''' <summary>
@@ -65,7 +65,7 @@ Namespace cyneLin.HAL
         ''' <returns></returns>
         Public Function HopGet(ByVal PropertyName As String, ByVal DefaultValue As String, ByVal Queue As Boolean) As String
             ' Queue is passed straight through; what False does is decided by the device.
-            Return M_D.HopGet(PropertyName, DefaultValue, Queue)
+            Return _FirmwareDevice.HopGet(PropertyName, DefaultValue, Queue)
         End Function
 
         ''' <summary>
@@ -79,7 +79,7 @@ Namespace cyneLin.HAL
             ' The overload is chosen by the type of DefaultValue. A Double gives an
             ' INumericResponse and a String gives an IStringResponse. An integer literal such as 0
             ' widens to Double, so it picks this overload.
-            Return M_D.Queue_HopGet(PropertyName, DefaultValue, OnResponse)
+            Return _FirmwareDevice.Queue_HopGet(PropertyName, DefaultValue, OnResponse)
         End Function
 
         ''' <summary>
@@ -92,7 +92,7 @@ Namespace cyneLin.HAL
         Public Function Queue_HopGet(ByVal PropertyName As String, ByVal DefaultValue As String, Optional OnResponse As ResponseCallback = Nothing) As IStringResponse
             ' String counterpart of the numeric queued get. OnResponse may stay Nothing when the
             ' caller polls the returned response instead.
-            Return M_D.Queue_HopGet(PropertyName, DefaultValue, OnResponse)
+            Return _FirmwareDevice.Queue_HopGet(PropertyName, DefaultValue, OnResponse)
         End Function
 
         ''' <summary>
@@ -106,7 +106,7 @@ Namespace cyneLin.HAL
         Public Function HopGet(ByVal PropertyName As String, ByVal DefaultValue As Double) As Double
             ' Double overload of the blocking get. DefaultValue is returned when the property is
             ' unavailable.
-            Return M_D.HopGet(PropertyName, DefaultValue)
+            Return _FirmwareDevice.HopGet(PropertyName, DefaultValue)
         End Function
 
         ''' <summary>
@@ -119,7 +119,7 @@ Namespace cyneLin.HAL
         ''' <param name="Queue">Whether to block until the call is complete (default = true)</param>
         ''' <returns></returns>
         Public Function HopGet(ByVal PropertyName As String, ByVal DefaultValue As Double, ByVal Queue As Boolean) As Double
-            Return M_D.HopGet(PropertyName, DefaultValue, Queue)
+            Return _FirmwareDevice.HopGet(PropertyName, DefaultValue, Queue)
         End Function
 
         ''' <summary>
@@ -132,7 +132,7 @@ Namespace cyneLin.HAL
             Set(ByVal Value As Object)
                 ' Write-only indexed property. The value is passed as Object and its type is not
                 ' checked here.
-                M_D.HopSet(PropertyName) = Value
+                _FirmwareDevice.HopSet(PropertyName) = Value
             End Set
         End Property
 
@@ -146,7 +146,7 @@ Namespace cyneLin.HAL
         Public WriteOnly Property HopSet(ByVal PropertyName As String, ByVal Queue As Boolean) As Object
             Set(ByVal Value As Object)
                 ' Same as the single-argument set, with the blocking choice left to the caller.
-                M_D.HopSet(PropertyName, Queue) = Value
+                _FirmwareDevice.HopSet(PropertyName, Queue) = Value
             End Set
         End Property
 
@@ -162,7 +162,7 @@ Namespace cyneLin.HAL
             Set(ByVal Value As Object)
                 ' Both flags are forwarded. Whether a missing peripheral reply blocks or fails
                 ' depends on the device.
-                M_D.HopSet(PropertyName, Queue, ExpectResponse) = Value
+                _FirmwareDevice.HopSet(PropertyName, Queue, ExpectResponse) = Value
             End Set
         End Property
 

@@ -788,10 +788,10 @@ Public Class HalDevice
             Continue For
           End If
 
-          Dim hex As HalCommandException = TryCast(ex, HalCommandException)
+          Dim CommandError As HalCommandException = TryCast(ex, HalCommandException)
           ' Error number 100 is retried without being reported and without deactivating the
           ' channel.
-          If Not hex Is Nothing AndAlso hex.Number = 100 Then
+          If Not CommandError Is Nothing AndAlso CommandError.Number = HalCommandException.ErrCode.CommandUnknown Then
             Me.Trace.Add("Suppressed first time Err= response...resending")
             Continue For
           End If

@@ -4,12 +4,12 @@ Namespace cyneLin.Scripting
     ''' forwarded with that number.
     ''' </summary>
     Friend Class ScriptProcessor
-        Private _VTP As ScriptingManager = Nothing
+        Private _Manager As ScriptingManager = Nothing
         Private ReadOnly _Number As Integer = Nothing
-        Friend Sub New(ByVal VTP As ScriptingManager, ByVal ProcessorNumber As Integer)
+        Friend Sub New(ByVal Manager As ScriptingManager, ByVal ProcessorNumber As Integer)
             If True Then
                 _Number = ProcessorNumber
-                _VTP = VTP
+                _Manager = Manager
             End If
         End Sub
         Public ReadOnly Property Number() As Integer
@@ -86,7 +86,7 @@ Namespace cyneLin.Scripting
         ''' status later. Only an immediate read updates the stored status.
         ''' </summary>
         Public Function GetProcessorStatus(Optional ByVal Queue As Boolean = False, Optional ByVal Callback As ResponseCallback = Nothing) As ProcessorStatus
-            Dim state As Double = _VTP.GetProcessorStatus(Number, Queue, Callback)
+            Dim state As Double = _Manager.GetProcessorStatus(Number, Queue, Callback)
             If (Not Queue) Then
                 Me.SetStatus(state)
             End If
@@ -96,16 +96,16 @@ Namespace cyneLin.Scripting
 
 
         Sub RunScript(ByVal Source As Object)
-            _VTP.ExecuteScript(Me, Source)
+            _Manager.ExecuteScript(Me, Source)
         End Sub
         Sub PauseScript(Optional ByVal Queue As Boolean = False)
-            _VTP.PauseScript(Number, Queue)
+            _Manager.PauseScript(Number, Queue)
         End Sub
         Sub StopScript(Optional ByVal Queue As Boolean = False)
-            _VTP.StopScript(Number, Queue)
+            _Manager.StopScript(Number, Queue)
         End Sub
         Sub ResumeScript(Optional ByVal Queue As Boolean = False)
-            _VTP.ResumeScript(Number, Queue)
+            _Manager.ResumeScript(Number, Queue)
         End Sub
 
 
@@ -115,21 +115,21 @@ Namespace cyneLin.Scripting
         ''' </summary>
         Default Public Property LocalVariable(ByVal VariableNumber As Integer, Optional ByVal DefaultValue As Double = 0, Optional ByVal Queue As Boolean = False) As Double
             Get
-                Return _VTP.Peek(Number, VariableNumber, DefaultValue, Queue, Nothing)
+                Return _Manager.Peek(Number, VariableNumber, DefaultValue, Queue, Nothing)
             End Get
             Set(ByVal value As Double)
-                _VTP.Poke(Number, VariableNumber, Queue, Nothing) = value
+                _Manager.Poke(Number, VariableNumber, Queue, Nothing) = value
             End Set
         End Property
         Public Function Peek(ByVal VariableNumber As Integer, ByVal DefaultValue As String, Optional ByVal Queue As Boolean = False, Optional ByVal TraceVariableName As String = Nothing) As String
-            Return _VTP.Peek(_Number, VariableNumber, DefaultValue, Queue, TraceVariableName)
+            Return _Manager.Peek(_Number, VariableNumber, DefaultValue, Queue, TraceVariableName)
         End Function
         Public Function Peek(ByVal VariableNumber As Integer, ByVal DefaultValue As Double, Optional ByVal Queue As Boolean = False, Optional ByVal TraceVariableName As String = Nothing) As Double
-            Return _VTP.Peek(_Number, VariableNumber, DefaultValue, Queue, TraceVariableName)
+            Return _Manager.Peek(_Number, VariableNumber, DefaultValue, Queue, TraceVariableName)
         End Function
         Public WriteOnly Property Poke(ByVal VariableNumber As Integer, Optional ByVal Queue As Boolean = False, Optional ByVal TraceVariableName As String = Nothing) As Object
             Set(ByVal value As Object)
-                _VTP.Poke(Number, VariableNumber, Queue, TraceVariableName) = value
+                _Manager.Poke(Number, VariableNumber, Queue, TraceVariableName) = value
             End Set
         End Property
 
@@ -139,16 +139,16 @@ Namespace cyneLin.Scripting
         ''' through to the manager.
         ''' </summary>
         Public Function PeekShared(ByVal SharedVariableNumber As Integer, ByVal DefaultValue As String, Optional ByVal Queue As Boolean = False, Optional ByVal TraceVariableName As String = Nothing) As String
-            Return _VTP.PeekShared(SharedVariableNumber, DefaultValue, Queue, TraceVariableName)
+            Return _Manager.PeekShared(SharedVariableNumber, DefaultValue, Queue, TraceVariableName)
         End Function
 
         Public Function PeekShared(ByVal SharedVariableNumber As Integer, ByVal DefaultValue As Double, Optional ByVal Queue As Boolean = False, Optional ByVal TraceVariableName As String = Nothing) As Double
-            Return _VTP.PeekShared(SharedVariableNumber, DefaultValue, Queue, TraceVariableName)
+            Return _Manager.PeekShared(SharedVariableNumber, DefaultValue, Queue, TraceVariableName)
         End Function
 
         Public WriteOnly Property PokeShared(ByVal VariableNumber As Integer, Optional ByVal Queue As Boolean = False, Optional ByVal TraceVariableName As String = Nothing) As Object
             Set(ByVal value As Object)
-                _VTP.PokeShared(VariableNumber, Queue, TraceVariableName) = value
+                _Manager.PokeShared(VariableNumber, Queue, TraceVariableName) = value
             End Set
         End Property
 

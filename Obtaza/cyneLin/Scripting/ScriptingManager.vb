@@ -73,13 +73,10 @@ Friend Class ScriptingManager : Implements IAppSupportObject
     ''' </summary>
     Private Function GetBestProcessorForExecution() As ScriptProcessor
         CheckCapabilities()
-        Dim Best As ScriptProcessor = Nothing
         For Each Processor As ScriptProcessor In _Processors
             Select Case Processor.GetProcessorStatus()
                 Case ProcessorStatus.Stopped, ProcessorStatus.Exception : Return Processor ' If we find one stopped or in exception, use it, regardless
             End Select
-            If Best IsNot Nothing Then Best = Processor '' Keep track of the most-recently-used processor
-            Best = Processor
         Next
         Return Nothing '' unsuccessful in finding one
     End Function
@@ -217,14 +214,14 @@ Friend Class ScriptingManager : Implements IAppSupportObject
         If VariableNumber < 0 Or VariableNumber > _Capabilities.ScriptLocalSize Then Throw New ArgumentException("Illegal variable number " & VariableNumber)
         If Processor <= 0 Or Processor > _Capabilities.ScriptProcessorCount Then Throw New ArgumentException("Illegal processor number " & Processor)
         If TraceVariableName Is Nothing Then TraceVariableName = "Local string # " & VariableNumber & " on " & Processor
-        Return _App.GetValue(HALFirmwareDevice.HALReferenceType.DataPool, CalcualteLocalVariableRef(Processor, VariableNumber), DefaultValue, Queue, TraceVariableName)
+        Return _App.GetValue(HALFirmwareDevice.HALReferenceType.DataPool, CalculateLocalVariableRef(Processor, VariableNumber), DefaultValue, Queue, TraceVariableName)
     End Function
     Friend Function Peek(ByVal Processor As Integer, ByVal VariableNumber As Integer, ByVal DefaultValue As Double, Optional ByVal Queue As Boolean = False, Optional ByVal TraceVariableName As String = Nothing) As Double
         CheckCapabilities()
         If VariableNumber < 0 Or VariableNumber > _Capabilities.ScriptLocalSize Then Throw New ArgumentException("Illegal variable number " & VariableNumber)
         If Processor <= 0 Or Processor > _Capabilities.ScriptProcessorCount Then Throw New ArgumentException("Illegal processor number " & Processor)
         If TraceVariableName Is Nothing Then TraceVariableName = "Local numeric # " & VariableNumber & " on " & Processor
-        Return _App.GetValue(HALFirmwareDevice.HALReferenceType.DataPool, CalcualteLocalVariableRef(Processor, VariableNumber), DefaultValue, Queue, TraceVariableName)
+        Return _App.GetValue(HALFirmwareDevice.HALReferenceType.DataPool, CalculateLocalVariableRef(Processor, VariableNumber), DefaultValue, Queue, TraceVariableName)
     End Function
     ''' <summary>
     ''' Written with property syntax, for example Poke(1, 5) = value. The value goes to PutValue
@@ -236,20 +233,20 @@ Friend Class ScriptingManager : Implements IAppSupportObject
             If VariableNumber < 0 Or VariableNumber > _Capabilities.ScriptLocalSize Then Throw New ArgumentException("Illegal variable number " & VariableNumber)
             If Processor <= 0 Or Processor > _Capabilities.ScriptProcessorCount Then Throw New ArgumentException("Illegal processor number " & Processor)
             If TraceVariableName Is Nothing Then TraceVariableName = "Local # " & VariableNumber & " on " & Processor
-            _App.SetValue(HALFirmwareDevice.HALReferenceType.DataPool, CalcualteLocalVariableRef(Processor, VariableNumber), _
+            _App.SetValue(HALFirmwareDevice.HALReferenceType.DataPool, CalculateLocalVariableRef(Processor, VariableNumber), _
                           Queue, True, TraceVariableName) = value
         End Set
     End Property
     ''' <summary>
     ''' Processor 3, variable 12 gives data pool reference 3012.
     ''' </summary>
-    Private Function CalcualteLocalVariableRef(ByVal Processor As Integer, ByVal VariableNumber As Integer) As Integer
+    Private Function CalculateLocalVariableRef(ByVal Processor As Integer, ByVal VariableNumber As Integer) As Integer
         Return (Processor * 1000) + VariableNumber
     End Function
     ''' <summary>
     ''' Shared variable 5 gives data pool reference 10005.
     ''' </summary>
-    Private Function CalcualteGlobalVariableRef(ByVal VariableNumber As Integer) As Integer
+    Private Function CalculateGlobalVariableRef(ByVal VariableNumber As Integer) As Integer
         Return 10000 + VariableNumber
     End Function
 
@@ -261,20 +258,20 @@ Friend Class ScriptingManager : Implements IAppSupportObject
         CheckCapabilities()
         If SharedVariableNumber < 0 Or SharedVariableNumber > _Capabilities.ScriptGlobalSize Then Throw New ArgumentException("Illegal variable number " & SharedVariableNumber)
         If TraceVariableName Is Nothing Then TraceVariableName = "Shared # " & SharedVariableNumber
-        Return _App.GetValue(HALFirmwareDevice.HALReferenceType.DataPool, CalcualteGlobalVariableRef(SharedVariableNumber), DefaultValue, Queue, TraceVariableName)
+        Return _App.GetValue(HALFirmwareDevice.HALReferenceType.DataPool, CalculateGlobalVariableRef(SharedVariableNumber), DefaultValue, Queue, TraceVariableName)
     End Function
     Public Function PeekShared(ByVal SharedVariableNumber As Integer, ByVal DefaultValue As Double, Optional ByVal Queue As Boolean = False, Optional ByVal TraceVariableName As String = Nothing) As Double
         CheckCapabilities()
         If SharedVariableNumber < 0 Or SharedVariableNumber > _Capabilities.ScriptGlobalSize Then Throw New ArgumentException("Illegal variable number " & SharedVariableNumber)
         If TraceVariableName Is Nothing Then TraceVariableName = "Shared # " & SharedVariableNumber
-        Return _App.GetValue(HALFirmwareDevice.HALReferenceType.DataPool, CalcualteGlobalVariableRef(SharedVariableNumber), DefaultValue, Queue, TraceVariableName)
+        Return _App.GetValue(HALFirmwareDevice.HALReferenceType.DataPool, CalculateGlobalVariableRef(SharedVariableNumber), DefaultValue, Queue, TraceVariableName)
     End Function
     Friend WriteOnly Property PokeShared(ByVal SharedVariableNumber As Integer, Optional ByVal Queue As Boolean = False, Optional ByVal TraceVariableName As String = Nothing) As Object
         Set(ByVal value As Object)
             CheckCapabilities()
             If SharedVariableNumber < 0 Or SharedVariableNumber > _Capabilities.ScriptGlobalSize Then Throw New ArgumentException("Illegal variable number " & SharedVariableNumber)
             If TraceVariableName Is Nothing Then TraceVariableName = "Shared # " & SharedVariableNumber
-            _App.SetValue(HALFirmwareDevice.HALReferenceType.DataPool, CalcualteGlobalVariableRef(SharedVariableNumber), _
+            _App.SetValue(HALFirmwareDevice.HALReferenceType.DataPool, CalculateGlobalVariableRef(SharedVariableNumber), _
                           Queue, True, TraceVariableName) = value
         End Set
     End Property
