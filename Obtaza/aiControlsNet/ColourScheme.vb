@@ -26,9 +26,9 @@ Public Class ColourScheme
     ''' This is the largest DisplayState value, used as an upper bound, so arrays can be indexed by
     ''' state directly. For example, a maximum of 3 gives ReDim x(3), with slots 0 to 3.
     ''' </summary>
-    Protected Shared ReadOnly RequiredStateColours As Integer = GetMaxmimumStateValue()
+    Protected Shared ReadOnly RequiredStateColours As Integer = GetMaximumStateValue()
 
-    Private Shared Function GetMaxmimumStateValue() As Integer
+    Private Shared Function GetMaximumStateValue() As Integer
         Dim Result As Integer = 0
 
         For Each State As DisplayState In System.Enum.GetValues(GetType(DisplayState))
@@ -83,7 +83,7 @@ Public Class ColourScheme
                     End If
                 Next
                 If DisplayColours.Length < 2 Then Exit Sub
-                DisplayColours(1) = DisplayColours(0).Disabled
+                DisplayColours(DisplayState.Disabled) = DisplayColours(DisplayState.Normal).Disabled
             End If
         Next
 
@@ -142,7 +142,7 @@ Public Class ColourScheme
                 Case DisplayState.Disabled
                     Return _Background(State)
                 Case Else
-                    Return _Background(0)
+                    Return _Background(DisplayState.Normal)
             End Select
         End Get
         Set(ByVal value As DisplayColour)
@@ -150,7 +150,7 @@ Public Class ColourScheme
                 Case DisplayState.Disabled
                     _Background(State) = value
                 Case Else
-                    _Background(0) = value
+                    _Background(DisplayState.Normal) = value
             End Select
             Change()
         End Set
@@ -173,7 +173,7 @@ Public Class ColourScheme
                 Case DisplayState.Disabled
                     Return _Border(State)
                 Case Else
-                    Return _Border(0)
+                    Return _Border(DisplayState.Normal)
             End Select
         End Get
         Set(ByVal value As DisplayColour)
@@ -181,7 +181,7 @@ Public Class ColourScheme
                 Case DisplayState.Disabled
                     _Border(State) = value
                 Case Else
-                    _Border(0) = value
+                    _Border(DisplayState.Normal) = value
             End Select
 
             Change()

@@ -52,8 +52,7 @@ Public Class DefaultPaintAdapter
 
     With Args
       Dim Flags As TextFormatFlags = TextFormatFlags.WordBreak Or TextFormatFlags.WordEllipsis
-      Dim Fonts = .Font
-      Dim Size As Size = TextRenderer.MeasureText(DisplayText, Fonts, New Size(Right - Left, 1000), Flags)
+      Dim Size As Size = TextRenderer.MeasureText(DisplayText, .Font, New Size(Right - Left, 1000), Flags)
       Dim Area As Rectangle = New Rectangle(Left, Top, Size.Width, Size.Height)
 
 

@@ -12,7 +12,7 @@ Public Class DefaultScrollValues
   Private _MinValue As Double = 0
   Private _Value As Double = 50
   Private _Span As Double = 1
-  Private _Orientatation As IScrollValues.ScrollValueOrientation = IScrollValues.ScrollValueOrientation.MaximumAtTopLeft
+  Private _Orientation As IScrollValues.ScrollValueOrientation = IScrollValues.ScrollValueOrientation.MaximumAtTopLeft
 
 #End Region
 
@@ -85,11 +85,11 @@ Public Class DefaultScrollValues
 
   Public Overridable Property Orientation() As IScrollValues.ScrollValueOrientation Implements IScrollValues.Orientation
     Get
-      Return _Orientatation
+      Return _Orientation
     End Get
     Set(ByVal value As IScrollValues.ScrollValueOrientation)
-      If value = _Orientatation Then Exit Property
-      _Orientatation = value
+      If value = _Orientation Then Exit Property
+      _Orientation = value
       NotifyRangeChanged()
     End Set
   End Property

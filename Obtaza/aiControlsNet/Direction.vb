@@ -37,8 +37,7 @@ Public Structure Direction
     ''' The result goes through the constructor, so it is wrapped again.
     ''' </summary>
     Function Rotate(ByVal Degrees As Double) As Direction
-        Dim Result As New Direction(Me._Angle + Degrees)
-        Return Result
+        Return New Direction(Me._Angle + Degrees)
     End Function
 
     ReadOnly Property NearestStandardValue() As StandardDirections
@@ -69,9 +68,7 @@ Public Structure Direction
     ''' For example, 270 + 180 = 450, which wraps to 90.
     ''' </summary>
     Function Opposite() As Direction
-        Dim Result As New Direction(Me._Angle + 180)
-
-        Return Result
+        Return New Direction(Me._Angle + 180)
     End Function
 
     Sub New(ByVal AngleInDegrees As Double)

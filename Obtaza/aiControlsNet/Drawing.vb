@@ -102,33 +102,33 @@ Public Class Drawing
         Dim R As Rectangle = New Rectangle(Left, Top, Right - Left, Bottom - Top)
         Dim X As Integer
         Dim Y As Integer
-        Dim Step_Renamed As Boolean
+        Dim DrawDot As Boolean
 
         Y = R.Top
         For X = R.Left To R.Right
-            ' Step_Renamed starts False, so the first pixel of a run is set. It is not reset
+            ' DrawDot starts False, so the first pixel of a run is set. It is not reset
             ' before the next edge, so the dot pattern carries on round the corner.
-            Step_Renamed = Not Step_Renamed
-            If Step_Renamed Then SetPixel(g, X, Y, Colour)
+            DrawDot = Not DrawDot
+            If DrawDot Then SetPixel(g, X, Y, Colour)
         Next
 
         For Y = R.Top To R.Bottom + 1
-            Step_Renamed = Not Step_Renamed
-            If Step_Renamed Then SetPixel(g, X, Y, Colour)
+            DrawDot = Not DrawDot
+            If DrawDot Then SetPixel(g, X, Y, Colour)
         Next
 
         Y = R.Top
         X = R.Left
         ' Reset here so the left edge starts on a set pixel again.
-        Step_Renamed = False
+        DrawDot = False
         For Y = R.Top To R.Bottom
-            Step_Renamed = Not Step_Renamed
-            If Step_Renamed Then SetPixel(g, X, Y, Colour)
+            DrawDot = Not DrawDot
+            If DrawDot Then SetPixel(g, X, Y, Colour)
         Next
 
         For X = R.Left To R.Right + 1
-            Step_Renamed = Not Step_Renamed
-            If Step_Renamed Then SetPixel(g, X, Y, Colour)
+            DrawDot = Not DrawDot
+            If DrawDot Then SetPixel(g, X, Y, Colour)
         Next
     End Sub
 

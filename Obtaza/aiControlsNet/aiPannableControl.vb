@@ -143,8 +143,7 @@ Public Class aiPannableControl
     Dim Area As Rectangle = New Rectangle(100 + XOffset, 100 + YOffset, 10, 10)
     Drawing.DrawFilledRectangle(e.Graphics, Area, _
                  New DisplayColour(System.Drawing.Color.Red))
-    Dim Size As Size = New Size(300, 5000)
-    Return Size
+    Return New Size(300, 5000)
 
   End Function
 

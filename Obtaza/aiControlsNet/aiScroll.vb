@@ -285,7 +285,7 @@ DeterminedSource:
     _ScrollController.Scroll(Me, Source, Direction)
   End Sub
 
-  Private Sub aiScrollBar_MouseMove(ByVal eventSender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
+  Private Sub aiScroll_MouseMove(ByVal eventSender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
     If Not Enabled Then Exit Sub
 
     If Not Slider.Grabbed Then Exit Sub
@@ -431,7 +431,7 @@ DeterminedSource:
     End Select
   End Sub
 
-  Private Sub aiScrollBar_MouseUp(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
+  Private Sub aiScroll_MouseUp(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
     ' The repeaters stop before the track flags are cleared. WhenSliderReleased is called only if
     ' a drag was in progress.
     StopScrolling()
@@ -457,7 +457,7 @@ DeterminedSource:
     DoScroll(IScrollController.ScrollSource.MouseWheel, Direction)
   End Sub
 
-  Private Sub aiScrollBar_Paint(ByVal eventSender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+  Private Sub aiScroll_Paint(ByVal eventSender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
     Dim g As Graphics = e.Graphics
     ' Hot spots are rebuilt on every paint because their positions depend on the slider.
     ClearHotSpots()

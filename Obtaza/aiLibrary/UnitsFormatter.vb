@@ -90,10 +90,10 @@ Public Class UnitsFormatter
         If Number = 0 Then Return "0"
 
         ' The number of digits to the left of the decimal
-        Dim NumLeftDigits As Integer = CInt(Abs(Number))
-        Dim NumLeftDigitsString As String = NumLeftDigits.ToString("0", Culture)
+        Dim IntegerPart As Integer = CInt(Abs(Number))
+        Dim IntegerPartText As String = IntegerPart.ToString("0", Culture)
         ' N counts the integer-part digits, for example 123.4 gives N = 3 and 0.5 gives N = 1.
-        Dim N As Integer = NumLeftDigitsString.Length
+        Dim N As Integer = IntegerPartText.Length
 
         'Number has at least sig figs, suppress fraction
         If N >= SigFigs Then Return Number.ToString("0", Culture)
@@ -101,15 +101,15 @@ Public Class UnitsFormatter
 
         ' This computes how many places the decimal point has to be after the
         ' first significant digit
-        Dim signum As Integer = CInt(Math.Floor(Math.Log10(Math.Abs(Number))))
+        Dim Exponent As Integer = CInt(Math.Floor(Math.Log10(Math.Abs(Number))))
         ' For values of 1 or more, the decimals fill the sig figs left after the integer part:
         ' 1.234 with SigFigs 3 gives 2 decimals, "1.23".
         Dim digits As Long = SigFigs - N
         ' Below 1, leading zeros count as decimals. 0.000325 with SigFigs 3 gives 4 - 1 + 3 = 6
         ' decimals, "0.000325".
-        If signum < 0 Then
+        If Exponent < 0 Then
             ' Special case for 0.00123456789; had an extra digit
-            digits = -signum - 1 + SigFigs
+            digits = -Exponent - 1 + SigFigs
         End If
 
         ' The MaxDigits cap beats SigFigs. 0.1234 with SigFigs 4 would need 4 decimals, is capped

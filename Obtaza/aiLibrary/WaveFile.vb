@@ -102,11 +102,11 @@ Public Class WaveFile
     ''' Each argument is one channel, in the file's channel order.
     ''' </summary>
     Public Sub WriteSamples(ByVal SampleOffset As Int32, ByVal Count As Int32, ByVal ParamArray Samples() As System.Array)
-        Dim Stream As New List(Of Array)
+        Dim Channels As New List(Of Array)
         For Each Channel As System.Array In Samples
-            Stream.Add(Channel)
+            Channels.Add(Channel)
         Next
-        WriteSamples(SampleOffset, Count, Stream)
+        WriteSamples(SampleOffset, Count, Channels)
     End Sub
 
     Public Sub WriteSamples(ByVal SampleOffset As Int32, ByVal Count As Int32, ByVal Samples As List(Of System.Array))

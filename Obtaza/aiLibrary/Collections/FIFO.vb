@@ -248,8 +248,7 @@ Namespace aiLibrary.Collections
                     Dim Obj As T = DirectCast(Item, T)
                     If Obj Is Nothing Then Return -1
                     ' Uses the default equality of T; -1 when absent.
-                    Dim i As Integer = L.IndexOf(Obj)
-                    Return i
+                    Return L.IndexOf(Obj)
                 End SyncLock
             Catch Except As Exception
                 Return -1
