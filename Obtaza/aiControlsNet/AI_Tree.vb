@@ -211,6 +211,7 @@ Public Class aiTree
         With Node
             For Count As Integer = 0 To .Count - 1
                 Dim Sub_Tree_Item As ITreeItem = GetTreeItemInterface(.Item(Count))
+                If Sub_Tree_Item Is Nothing Then Continue For
                 Dim FoundSubItem As Boolean = ExpandBranchWithItem(Sub_Tree_Item, Item)
                 Sub_Tree_Item.Expanded = FoundSubItem
                 FoundItem = FoundItem Or FoundSubItem
@@ -344,7 +345,7 @@ Public Class aiTree
         Dim Item As ITreeItem = GetTreeItemInterface(Branch)
         If Item Is Nothing Then Return 0
 
-        _Info.Font = CType(Font.Clone, Font)
+        If _Info.Font Is Nothing OrElse Not _Info.Font.Equals(Font) Then _Info.Font = CType(Font.Clone, Font)
 
         ' Disabled outranks selected, selected outranks hot-tracked, and anything else is normal.
         If Enabled = False Then _Info.State = PaintArguments.DisplayState.Disabled _
@@ -464,7 +465,7 @@ Public Class aiTree
             ' If the root is shown in the tree, we don't have to draw the tree lines
             ' for its children off to the left of their parent.  This is tidier.
             If _ShowRoot Then
-                SuggestedHeight += PaintBranch(_Root, SuggestedHeight + YOffset, _ExpanderAttr.Size + 6, Right, e.Graphics, _ColourScheme)
+                SuggestedHeight += PaintBranch(_Root, SuggestedHeight + YOffset, _ExpanderAttr.Size + 6, Bounds.Right, e.Graphics, _ColourScheme)
             Else
                 Dim RootNode As ITreeItem = GetTreeItemInterface(_Root)
                 If RootNode IsNot Nothing Then
@@ -478,7 +479,7 @@ Public Class aiTree
                                     ParentLineX = _ExpanderAttr.Size + 6
                                     ParentLineY = SuggestedHeight + YOffset
                                 End If
-                                SuggestedHeight += PaintBranch(Node, SuggestedHeight + YOffset, _ExpanderAttr.Size + 6, Right, e.Graphics, _ColourScheme, ParentLineX, ParentLineY)
+                                SuggestedHeight += PaintBranch(Node, SuggestedHeight + YOffset, _ExpanderAttr.Size + 6, Bounds.Right, e.Graphics, _ColourScheme, ParentLineX, ParentLineY)
                             End If
                         Next
                     End With
