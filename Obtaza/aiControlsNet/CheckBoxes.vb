@@ -26,7 +26,7 @@ Public Class CheckBoxes
         Dim y As Integer = R.Bottom - R.Height \ 4
         Using p As New Pen(CheckColour)
             'Draw the check mark'
-            For t As Integer = 0 To Thickness
+            For t As Integer = 0 To Thickness - 1
                 g.DrawLine(p, x, y, x + Size, y - Size)
                 g.DrawLine(p, x, y, x - Size, y - Size)
                 y -= 1
