@@ -198,7 +198,7 @@ Public Class Colours
 
         ' Hue turns 180°, so 90 becomes 270 and 200 becomes 20.
         Dim H As Double = HSV.Hue + 180
-        If H > 360 Then H -= 360
+        If H >= 360 Then H -= 360
         If H < 0 Then H += 360
 
         ' Adding 1 and taking 1 back leaves saturation unchanged, except 0, which becomes 1.
