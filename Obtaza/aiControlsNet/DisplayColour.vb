@@ -83,7 +83,7 @@ Public Class DisplayColour
     Function Disabled() As DisplayColour
         Dim Result As New DisplayColour(Me)
         Result.Primary = Colours.GetDisabledColour(_Primary)
-        Result.Secondary = Colours.GetDisabledColour(_Secondary)
+        Result._Secondary = Colours.GetDisabledColour(_Secondary)
         Return Result
     End Function
 
