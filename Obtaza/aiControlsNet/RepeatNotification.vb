@@ -57,6 +57,7 @@ Public Class RepeatNotification
         ' Stopping during Notify means the next interval is counted from when the handler returns.
         _Timer.Enabled = False
         Notify()
+        If _Timer Is Nothing OrElse _Timer IsNot sender Then Exit Sub
         _Timer.Interval = _RepeatDelay
         _Timer.Enabled = True
     End Sub
