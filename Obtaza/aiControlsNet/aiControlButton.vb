@@ -95,6 +95,7 @@ Namespace aiControlsNet
         Else
             _Depressed = False
         End If
+        Me.Invalidate()
         ' Releasing outside the control still ends the press and raises ButtonUp, but no click
         ' follows.
         If Not Me.ClientRectangle.Contains(Me.PointToClient(Cursor.Position)) Then Exit Sub
