@@ -93,6 +93,7 @@ Public Class aiHotTrackingControl
     ' A miss clears the hot item and raises no action.
     If Hit Is Nothing Then
       HotItem = Nothing
+      If Type <> HitAction.MouseMove Then _MouseDownOnObject = Nothing
       Exit Sub
     End If
     HotItem = Hit
