@@ -45,7 +45,7 @@ Public Class aiPannableControl
 
   Private Sub aiPannableControl_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
-    _VScroll = New aiScroll
+    If _VScroll Is Nothing Then _VScroll = New aiScroll
     With _VScroll
       .Vertical = True
       .Width = cDefaultScrollWidth
