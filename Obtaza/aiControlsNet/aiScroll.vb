@@ -533,7 +533,7 @@ DeterminedSource:
         Dim fg As New DisplayColour(_ColourScheme.Foreground(SliderState))
         fg.GradientDirection = fg.GradientDirection.Opposite()
         Dim Border As New DisplayColour(_ColourScheme.Border(SliderState))
-        Border.GradientDirection = fg.GradientDirection.Opposite()
+        Border.GradientDirection = Border.GradientDirection.Opposite()
 
         ' For example, a slider 16 pixels wide with HatchLength 50 gives (16 - 2) * 50 / 100 = 7.
         Dim HatchLength As Integer = (SliderR.Right - SliderR.Left - 2) * Slider.HatchLength / 100
