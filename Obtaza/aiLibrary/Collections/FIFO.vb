@@ -196,7 +196,6 @@ Namespace aiLibrary.Collections
                     ' value.
                     If Index < 0 Or Index >= L.Count Then Return Nothing
                     Dim X As T = L(Index)
-                    If X Is Nothing Then Return Nothing
                     L.RemoveAt(Index)
                     ' Here Changed is raised with L still held. SyncLock is re-entrant, so a
                     ' handler may call back into the queue, but other threads block until it
