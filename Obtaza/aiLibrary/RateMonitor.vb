@@ -24,6 +24,7 @@ Namespace aiLibrary
         ''' Held as Double; Int64 values above 2^53 lose precision.
         ''' </summary>
         Protected _PreviousValue As Double = 0
+        Private ReadOnly _UpdateLock As New Object
 
 
         Protected Sub New(ByVal CounterToMonitor As Counter)
@@ -79,19 +80,22 @@ Namespace aiLibrary
             End If
             ' Example: a rise of 1000 over 2500 ms gives 400 per second. Calls within the same
             ' millisecond read 0 and are divided by 1 second instead.
-            Dim Time As Double = _Stopwatch.ElapsedMilliseconds / 1000 'In SECONDS
-            If Time <= 0 Then Time = 1
-            With _Stopwatch
-                ' Restarted straight after the read, so the next period starts here.
-                .Reset()
-                .Start()
-            End With
-            Dim NowValue As Double = Me._Counter.Value
-            _Rate = (NowValue - _PreviousValue) / Time
-            If _Rate < 0 Then
-                If Me._Counter.IsUpCounter Then _Rate = 0
-            End If
-            _PreviousValue = NowValue
+            SyncLock _UpdateLock
+                Dim Time As Double = _Stopwatch.ElapsedMilliseconds / 1000 'In SECONDS
+                If Time <= 0 Then Time = 1
+                With _Stopwatch
+                    ' Restarted straight after the read, so the next period starts here.
+                    .Reset()
+                    .Start()
+                End With
+                Dim NowValue As Double = Me._Counter.Value
+                Dim NewRate As Double = (NowValue - _PreviousValue) / Time
+                If NewRate < 0 Then
+                    If Me._Counter.IsUpCounter Then NewRate = 0
+                End If
+                _Rate = NewRate
+                _PreviousValue = NowValue
+            End SyncLock
         End Sub
 
         Public Overrides Function ToString() As String
