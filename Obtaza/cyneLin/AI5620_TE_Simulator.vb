@@ -1069,10 +1069,10 @@ Namespace cyneLin
 
       Public Property ThresholdOnHookCurrent As DCCurrent
         Get
-          Return DCCurrent.InMilliAmps(_App.HopGet("LineState.IOffHook", 1.0))
+          Return DCCurrent.InMilliAmps(_App.HopGet("LineState.IOnHook", 1.0))
         End Get
         Set(value As DCCurrent)
-          _App.HopSet("LineState.IOffHook") = value.ValueInMilliAmps
+          _App.HopSet("LineState.IOnHook") = value.ValueInMilliAmps
         End Set
       End Property
 
@@ -2544,6 +2544,7 @@ Namespace cyneLin
       Public Sub Disconnect(AtTime As TimeStamp)
         If AtTime Is Nothing AndAlso _DisconnectState = SchedulableSignalGenerator.SignalGeneratorState.Inactive Then
           Disconnect()
+          Exit Sub
         End If
 
         Dim Count As Integer = 0

@@ -14,7 +14,7 @@ class Ai5620 : Device
         {
             ("TimerA.Rollover", 524288), ("Status.Interval", 0.25), ("Measure.Smoothing", 0.998), ("Measure.DCSmoothing", 0.994),
             ("TelInt.OffHkDCRes", 150), ("TelInt.ACResistance", 600), ("TelInt.BalanceRes", 600),
-            ("LineState.VDisconnect", 2), ("LineState.VInUse", 19), ("LineState.VOnHook", 21), ("LineState.IDisconnect", 0.5), ("LineState.IOffHook", 10),
+            ("LineState.VDisconnect", 2), ("LineState.VInUse", 19), ("LineState.VOnHook", 21), ("LineState.IDisconnect", 0.5), ("LineState.IOffHook", 10), ("LineState.IOnHook", 1),
             ("Signal.MeterSource", 1), ("Signal.DetectorSource", 1), ("Signal.TelIntSource", 1),
             ("DTMF.FreqTol", 1.5), ("DTMF.MinLevel", 0.01), ("FSK.LevelThreshold", 0.01), ("MeterPulse.FreqTol", 1), ("MeterPulse.MinLevel", 0.01),
             ("ToneA.Freq", 1000), ("ToneB.Freq", 1000), ("ToneC.Freq", 1000), ("ToneD.Freq", 1000), ("Data.PatternLength", 16),

@@ -100,7 +100,10 @@ Public Class AI5620Tests
         TE.ToneB.Generate(New Tone(SignalLevel.InVrms(0.2), Frequency.InHz(700)))
         TE.Meter.AcMeasurementSpeed = AI5620_TE_Simulator.ACMeasurementSpeed.Slow
         TE.DigitalIO.OutputA = AI5620_TE_Simulator.DigitalIOManager.OutputAState.Output_High
+        TE.LineState.ThresholdOffHookCurrent = DCCurrent.InMilliAmps(12)
         TE.ResetToDefaultSettings()
+        Assert.Equal(10.0, TE.LineState.ThresholdOffHookCurrent.ValueInMilliAmps, 3)
+        Assert.Equal(1.0, TE.LineState.ThresholdOnHookCurrent.ValueInMilliAmps, 3)
         Assert.False(TE.TelInt.IsOffHook)
         Assert.True(Impedance.Resistive_600 = TE.TelInt.ACImpedance)
         Assert.False(TE.ToneB.IsActive)
