@@ -194,7 +194,7 @@ Namespace cyneLin.BaseClasses
       MyBase.Initialize()
       ' A corrupted device gets no heartbeat.
       If IsCorrupted Then Exit Sub
-      If GetType(AI7280_PrimaryApplication) Is Me.GetType() Then
+      If TypeOf Me Is AI5120_PrimaryApplication Then
         StartHeartBeat(250, 1)
       End If
     End Sub
