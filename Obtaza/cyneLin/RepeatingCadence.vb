@@ -21,7 +21,7 @@ Namespace cyneLin
         Public Overloads Shared Operator =(ByVal T1 As OnOffPattern, ByVal T2 As OnOffPattern) As Boolean
             If T1 Is Nothing AndAlso T2 Is Nothing Then Return True
             If (T1 Is Nothing) Xor (T2 Is Nothing) Then Return False
-            Return (CType(T1.OnTime, PhysicalMeasure) = CType(T2.OnTime, PhysicalMeasure))
+            Return (CType(T1.OnTime, PhysicalMeasure) = CType(T2.OnTime, PhysicalMeasure)) AndAlso (CType(T1.OffTime, PhysicalMeasure) = CType(T2.OffTime, PhysicalMeasure))
         End Operator
 
         Public Overloads Shared Operator <>(ByVal T1 As OnOffPattern, ByVal T2 As OnOffPattern) As Boolean
