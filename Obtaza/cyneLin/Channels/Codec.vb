@@ -37,7 +37,7 @@ Friend MustInherit Class Codec
         If Index < 0 Or Index >= Data.Count Then
             Throw New IndexOutOfRangeException
         End If
-        If Index + Count - 1 > Data.Count Then
+        If Index + Count - 1 >= Data.Count Then
             Throw New IndexOutOfRangeException
         End If
         ' One element per copied byte; Index 2 with Count 3 copies Data(2) to Data(4).
