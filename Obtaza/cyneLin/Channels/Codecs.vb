@@ -230,7 +230,7 @@ Namespace cyneLin.Channels
             Get
                 If TypeOf C Is PacketShortBinary Then Return DirectCast(C, PacketShortBinary).Payload.Length + 3
                 If TypeOf C Is PacketLongBinary Then Return DirectCast(C, PacketLongBinary).Payload.Length + 4
-                If TypeOf C Is PacketDataString Then Return DirectCast(C, PacketDataString).Payload.Length + 3
+                If TypeOf C Is PacketDataString Then Return S.GetByteCount(DirectCast(C, PacketDataString).Payload) + 3
                 Return 0
             End Get
         End Property
@@ -319,8 +319,8 @@ Namespace cyneLin.Channels
                                     If PayloadLength = 2 Then 'Length test
                                         'Get the length
                                         ExpectedLength = (Payload(1) * 256) + Payload(0)
-                                        ' Lengths 0 and 1 are refused and the frame is discarded.
-                                        If ExpectedLength < 2 Then 'invalid length test
+                                        ' A negative length is refused and the frame is discarded.
+                                        If ExpectedLength < 0 Then 'invalid length test
                                             _Channel.OnException(New CommunicationException("Invalid type 1 packet length " & ExpectedLength & " detected: Receiver reset", Nothing, ExceptionSeverity.Critical))
                                             Me.Reset()
                                             State = RXState.Idle
