@@ -8,6 +8,7 @@ Namespace cyneLin.Channels
 Friend Class ComTraceControl
     Private _Trace As CommunicationTrace = Nothing
     Private _Filter As ComTraceFilter
+    Private _FilterBoxes As New List(Of CheckBox)
 
     Public Property Trace() As CommunicationTrace
         Get
@@ -32,6 +33,12 @@ Friend Class ComTraceControl
     Private Sub UpdateCheckboxes()
         Dim Left As Integer = 5
         Dim Top As Integer = 15
+        For Each OldItem As CheckBox In _FilterBoxes
+            RemoveHandler OldItem.Click, AddressOf FilterCheckClick
+            grp_Filter.Controls.Remove(OldItem)
+            OldItem.Dispose()
+        Next
+        _FilterBoxes.Clear()
         If _Filter IsNot Nothing Then
             ' Every public readable and writable Boolean property of the filter gets a checkbox,
             ' so adding one to ComTraceFilter adds a filter option with no change here.
@@ -50,6 +57,7 @@ Friend Class ComTraceControl
                     AddHandler NewItem.Click, AddressOf FilterCheckClick
                     Top += NewItem.Height
                     grp_Filter.Controls.Add(NewItem)
+                    _FilterBoxes.Add(NewItem)
                 End With
             Next
             ' Sized to the stacked boxes plus a 5-pixel bottom margin.
@@ -112,6 +120,7 @@ Friend Class ComTraceControl
 
     Private Sub chk_Freeze_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chk_Freeze.Click
         ' Click is raised after the CheckBox toggles, so Checked already holds the new state.
+        If _Trace Is Nothing Then Return
         _Trace.IsFrozen = chk_Freeze.Checked
     End Sub
 
