@@ -63,8 +63,8 @@ Friend MustInherit Class ComTracePaintAdapter
         ' Items with no direction show no time, and the line then begins with the two separator
         ' spaces.
         If Com.Direction = Communication.TransmissionDirection.None Then Return ""
-        ' hh is the 12-hour clock with no AM/PM, so 14:05:09 and 7 ms shows as "02:05:09.007".
-        Return Com.TimeOnWire.ToString("hh:mm:ss.", CultureInfo.InvariantCulture) & Com.TimeOnWire.Millisecond.ToString("000")
+        ' HH is the 24-hour clock, so 14:05:09 and 7 ms shows as "14:05:09.007".
+        Return Com.TimeOnWire.ToString("HH:mm:ss.", CultureInfo.InvariantCulture) & Com.TimeOnWire.Millisecond.ToString("000")
     End Function
 
     Public Overrides Function Paint(ByVal Top As Integer, ByVal Left As Integer, ByVal Right As Integer, ByVal Args As PaintArguments, ByVal Sender As Object, ByVal g As System.Drawing.Graphics, ByRef ExpanderOffset As Integer) As System.Drawing.Rectangle
