@@ -78,7 +78,7 @@ Namespace cyneLin.Channels
                 ReDim _Data(Length - 1)
                 Array.Copy(Data, Index, _Data, 0, Length)
             End If
-            MarkTransmission(Direction, Data.Length)
+            MarkTransmission(Direction, _Data.Length)
         End Sub
         Friend Overrides Property TraceName As String
             Get
