@@ -94,9 +94,9 @@ Friend Class ComPort
         Dim DCBlength As Int32
         Dim BaudRate As Int32
         Dim fBitFields As Int32
-        Dim wReserved As Int32
-        Dim XonLim As Int32
-        Dim XoffLim As Int32
+        Dim wReserved As Int16
+        Dim XonLim As Int16
+        Dim XoffLim As Int16
         Dim ByteSize As Byte
         Dim Parity As Byte
         Dim StopBits As Byte
