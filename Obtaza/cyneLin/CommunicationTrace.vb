@@ -94,7 +94,7 @@ Namespace cyneLin
                     With X
                         Select Case .Direction
                             Case Channels.Communication.TransmissionDirection.Received, Channels.Communication.TransmissionDirection.Sent
-                                F.Write(.TimeOnWire.ToString("ddd d MMM hh:mm:ss.FFF") & vbTab)
+                                F.Write(.TimeOnWire.ToString("ddd d MMM HH:mm:ss.FFF") & vbTab)
                                 F.Write(System.Enum.GetName(GetType(Channels.Communication.TransmissionDirection), .Direction) & vbTab)
                                 F.Write("TRACENAME=" & .TraceName & vbTab)
                             Case Else
