@@ -77,7 +77,7 @@ Public Class DTMFDetector
     'Detected Signal Frequencies
     Public ReadOnly Property RowFrequency() As Frequency
         Get
-            Return Frequency.InHz(_App.HopGet("DTMF.RowFreq", 0D))
+            Return Frequency.InHz(_App.HopGet("DTMF.HighFreq", 0D))
         End Get
     End Property
 

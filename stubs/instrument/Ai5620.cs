@@ -190,7 +190,7 @@ class Ai5620 : Device
 
         var seen = Program.Line.Signals(this, V("Signal.DetectorSource")).ToList();
         var d = On("DTMF.Enable") ? DualTone(seen, Rows, Cols, V("DTMF.FreqTol"), V("DTMF.MinLevel")) : null;
-        if (d != null && dtmf == null) { SetV("DTMF.LowFreq", d["lowfreq"]); SetV("DTMF.RowFreq", d["lowfreq"]); SetV("DTMF.LowLevel", d["lowlevel"]); SetV("DTMF.HighLevel", d["highlevel"]); }
+        if (d != null && dtmf == null) { SetV("DTMF.LowFreq", d["lowfreq"]); SetV("DTMF.HighFreq", d["highfreq"]); SetV("DTMF.LowLevel", d["lowlevel"]); SetV("DTMF.HighLevel", d["highlevel"]); }
         if (Track("dtmfcap", ref dtmf, d, abs, "starttime", "stoptime")) Script("S:D");
         if (Track("cascap", ref cas, DualTone(seen, [2130], [2750], 1.5, 0.01), abs, "starttime", "stoptime")) Script("S:C");
         var r = seen.FirstOrDefault(t => t.Kind == "ring");
