@@ -186,7 +186,7 @@ Namespace cyneLin
                 'meaning that the make interval is complete.                  
 
                 If (_LastPulseEdge IsNot Nothing) AndAlso _
-                (Edge.Time < _LastPulseEdge.Time) Then Stop
+                (Edge.Time < _LastPulseEdge.Time) Then _PulseEdges.Clear()
 
                 ' An edge whose device time is 0 discards any digit being collected.
                 If (Edge.Time.DeviceTime = 0.0) Then
@@ -678,6 +678,7 @@ Namespace cyneLin
       ' A holder of the AM reservation keeps both generators across stop and start. They are
       ' released here only when nobody holds the AM resource.
       If Not IsReserved Then RevokeResourceReservations()
+      _State = SignalGeneratorState.Inactive
     End Sub
     Private _Resource As New ReservableResource("AM Modulator", AddressOf OnRevoke)
     Public ReadOnly Property IsReserved() As Boolean Implements IReservableResource.IsReserved
@@ -697,6 +698,7 @@ Namespace cyneLin
         Return Result
       Catch ex As Exception
         RevokeResourceReservations()
+        If Result IsNot Nothing Then Result.Revoke()
         Throw ex
       End Try
     End Function
