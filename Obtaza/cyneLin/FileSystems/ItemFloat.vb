@@ -78,7 +78,7 @@ Friend Class ItemFloat
         Dim X As Double
         ' If the text does not parse, this throws with Critical severity after _Value has already
         ' been replaced.
-        If Not Double.TryParse(_Value, X) Then
+        If Not Double.TryParse(_Value, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, X) Then
             Throw New FileSystemException("Floating Flash item " & Number & " contains illegal value " & _Value, Nothing, ExceptionSeverity.Critical)
         End If
     End Sub
