@@ -51,9 +51,9 @@ Friend Class ItemString
 
     ''' <summary>Sets item data in APF data format (as exchanged with devices)</summary>
     Friend Overrides Sub SetAPFData(APFValue As String)
-        ' SetAPFData and LoadItemData do not apply the 64-character check that the Value setter
+        ' LoadItemData does not apply the 64-character check that the Value setter
         ' applies.
-        _Value = APFValue
+        Me.Value = APFValue
     End Sub
 
     Friend Overrides Sub LoadItemData(ByVal Data() As Byte, ByVal ActualLength As Integer, ByVal PartiallyLoaded As Boolean)
