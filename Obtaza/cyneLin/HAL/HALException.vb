@@ -47,7 +47,7 @@ Namespace cyneLin.HAL
                 Case 100 To 199 : Return New HalCommandException(Number)
                 Case 500 To 599 : Return New HalReferenceException(Number)
                 Case 1000 To 1999 : Return New VTPException(Number)
-                Case 120000 To 189999 : Return New HOPException(Number)
+                Case 100000 To 189999 : Return New HOPException(Number)
                 Case Else : Return New ErrException(Number)
             End Select
         End Function
