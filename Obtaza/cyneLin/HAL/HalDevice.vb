@@ -376,7 +376,9 @@ Public Class HalDevice
   ''' Ends a connection to the device
   ''' </summary>
   Public Overrides Sub Close()
-    _Contexts.Clear()             'ensure that we're dealing with no contexts
+    SyncLock _Contexts
+      _Contexts.Clear()             'ensure that we're dealing with no contexts
+    End SyncLock
 
     If Not _Channel Is Nothing Then _Channel.Close()
     ' With no channel, IsConnected and IsActive report False and Trace returns Nothing.
@@ -589,7 +591,7 @@ Public Class HalDevice
   ''' Release is an efficient way to send
   ''' multiple commands in the same transmission.</remarks>
   Protected Friend Sub Release(ByVal ThrowExceptions As Boolean)
-    DoRelease(GetContext())
+    DoRelease(GetContext(), ThrowExceptions:=ThrowExceptions)
   End Sub
 
   ''' <summary>
@@ -620,11 +622,13 @@ Public Class HalDevice
     Dim ctxt As TransactionContext = Nothing
     ' Each thread has its own queue keyed by managed thread ID. Commands queued on one thread are
     ' released only by a Release call made on that same thread.
-    If _Contexts.TryGetValue(Threading.Thread.CurrentThread.ManagedThreadId, ctxt) Then Return ctxt
-    If Not Create Then Return Nothing
-    ctxt = New TransactionContext(Threading.Thread.CurrentThread.ManagedThreadId)
+    SyncLock _Contexts
+      If _Contexts.TryGetValue(Threading.Thread.CurrentThread.ManagedThreadId, ctxt) Then Return ctxt
+      If Not Create Then Return Nothing
+      ctxt = New TransactionContext(Threading.Thread.CurrentThread.ManagedThreadId)
 
-    _Contexts.Add(ctxt.ThreadID, ctxt)
+      _Contexts.Add(ctxt.ThreadID, ctxt)
+    End SyncLock
     Return ctxt
   End Function
 
@@ -659,7 +663,7 @@ Public Class HalDevice
 #Region "HAL Command Formatting and parsing"
 
   Friend Sub Release(ByVal ThrowExceptions As Boolean, ByVal Attributes As Communication.AttributeFlags)
-    DoRelease(GetContext(), Attributes)
+    DoRelease(GetContext(), Attributes, ThrowExceptions)
   End Sub
   ''' <summary>
   ''' Sends the enqueued commands of a context.
@@ -674,12 +678,13 @@ Public Class HalDevice
       ' Marked as sent before sending, so a second Release of the same batch does nothing and the
       ' next Enqueue on this thread starts a fresh list.
       Context.Sent = True
-      ' While _FirstAttempt is set, the whole batch is handed to TryRelease three times in a row;
-      ' otherwise it is handed over once.
+      ' While _FirstAttempt is set, the whole batch is handed to TryRelease up to three times, until
+      ' a pass ends the start-up phase; otherwise it is handed over once.
       Dim NumberOfAttempts As Integer = 1 : If _FirstAttempt Then NumberOfAttempts = 3
 
       For i As Integer = 1 To NumberOfAttempts
         TryRelease(Context, Attributes, ThrowExceptions)
+        If Not _FirstAttempt OrElse Not Context.Transactions.Exists(Function(t) t.ExpectResponse) Then Exit For
       Next
       ' Callbacks run after all attempts, still inside the lock, whether or not the batch
       ' succeeded. A failed transaction hands over its default value.
