@@ -265,7 +265,7 @@ Namespace cyneLin
 
             'We need to give the kernel a chance to initialize itself (so we don't try to connect
             'to it too soon)
-            Threading.Thread.Sleep(3000)
+            Threading.Thread.Sleep(BootTimeout)
 
             'Return control back to application programmer
             Return aiDevice.Connect(CommMed)
