@@ -557,7 +557,7 @@ Namespace cyneLin
 
 
         Protected Friend Overridable Function Queue_GetValue(ByVal ReferenceType As HALReferenceType, ByVal Number As Integer, ByVal DefaultValue As String, Optional ByVal TraceName As String = "", Optional ByVal OnResponse As ResponseCallback = Nothing) As IStringResponse
-            Return Me.Queue(Me.GetValueCmd(ReferenceType, HALDataType.NumericValue, Number), DefaultValue, False, TraceName, OnResponse)
+            Return Me.Queue(Me.GetValueCmd(ReferenceType, HALDataType.StringValue, Number), DefaultValue, False, TraceName, OnResponse)
         End Function
 
         Protected Friend Overridable Sub Queue_SetValue(ByVal ReferenceType As HALReferenceType, ByVal Number As Integer, ByVal Value As Object, Optional ByVal ExpectResponse As Boolean = True, Optional ByVal ValueName As String = "")
@@ -710,9 +710,11 @@ Namespace cyneLin
             Me.SupressCommunicationErrors = True
             Send(">HN11=1", False, False, "Hard Reset Command", False)
 
-            ' Waits with no time limit for the reset command to leave the port before the medium
+            ' Waits up to about 10 s for the reset command to leave the port before the medium
             ' is closed.
-            Do While IsDataPendingToTransmit
+            Dim WD As New Stopwatch()
+            WD.Start()
+            Do While IsDataPendingToTransmit AndAlso WD.ElapsedMilliseconds < 10000
                 Thread.Sleep(10)
             Loop
 
@@ -991,8 +993,8 @@ Namespace cyneLin
                         Dim u As UnitID = New UnitID(inf)
                         If u.IsValid And u = Me.UnitID Then
                             ' The matching port is detached as a raw medium to serve as the
-                            ' bootloader channel. Ports that do not match are closed only when the
-                            ' query throws.
+                            ' bootloader channel. Ports that do not match are closed before the
+                            ' next port is tried.
                             HostBackChannel = d2.CloseAndExtractMedium
                             Exit For
                         End If
@@ -1000,6 +1002,7 @@ Namespace cyneLin
                         d2.Close()
                     End Try
 
+                    If d2 IsNot Nothing AndAlso d2.IsConnected Then d2.Close()
                     d2 = Nothing
                 Next
 
