@@ -289,7 +289,7 @@ Namespace cyneLin
             Dim EndOfMessageBody As Integer = ExpectedLength 'The position in the array that would hold the checksum byte ("Data(EndOfMessageBody)"
 
             If Data.Length > ExpectedByteCount Then
-                ' Extra bytes are only a minor problem, and the parameter loop below still walks
+                ' Extra bytes are only a minor problem, and the parameter loop below stops before
                 ' them.
                 Problems.Add(New FSKDataMinorProblem(Data.Length - ExpectedByteCount & " trailing bytes after message"))
             ElseIf Data.Length < ExpectedByteCount Then
@@ -320,11 +320,12 @@ Namespace cyneLin
             Dim PosInData As Integer = 2
             Dim BytesLeftInMessage As Integer
 
-            ' The last byte of Data is always treated as the checksum and never read as parameter
-            ' data.
-            While PosInData < Data.Length - 1
+            ' The checksum byte (or the last byte of a truncated message) and anything after it
+            ' are never read as parameter data.
+            Dim ChecksumPos As Integer = Math.Min(Data.Length, ExpectedByteCount) - 1
+            While PosInData < ChecksumPos
                 'Retrieving the type and length will increment the Position counter
-                BytesLeftInMessage = Data.Length - PosInData - 1  'evaluate this on every loop, its value changes
+                BytesLeftInMessage = ChecksumPos - PosInData  'evaluate this on every loop, its value changes
                 If Data.Length < 2 Then
                     Problems.Add(New FSKDataInvalidFormat("Not enough message data to decode type and length of parameter " & Parameters.Count + 1))
                     Exit While
@@ -334,7 +335,7 @@ Namespace cyneLin
                 PosInData += 2
                 ' The count of bytes left excludes that final checksum byte. Example: in 13 bytes,
                 ' with a parameter header at 2 and 3, 13-4-1=8 bytes remain for its data.
-                BytesLeftInMessage = Data.Length - PosInData - 1 'evaluate this on every loop, its value changes
+                BytesLeftInMessage = ChecksumPos - PosInData 'evaluate this on every loop, its value changes
 
                 ' A parameter longer than what remains ends parsing. Parameters already read are
                 ' kept.

@@ -92,6 +92,10 @@ Public Class CallerIDTests
         Assert.Contains("checksum", Problem.Message)
         Dim Truncated = FSKData.Parse(Nothing, Bytes.Take(20).ToArray())
         Assert.Contains(Truncated.Problems, Function(P) P.Message.StartsWith("Truncated"))
+        Dim Good = TIA.CallSetupMessage(Dec15, "Example Caller", "5550100123").GetBytes()
+        Dim Repeated = DirectCast(FSKData.Parse(Nothing, Good.Concat(Good).ToArray()), MDMFCallerIDData)
+        Assert.Equal(3, Repeated.ParameterCount)
+        Assert.Equal(FSKDataProblem.ErrorSeverity.Minor, Assert.Single(Repeated.Problems).Severity)
     End Sub
 
     <Fact>
