@@ -176,10 +176,10 @@ Namespace cyneLin
         ''' </summary>
         ''' <param name="LeaveSignalsActive">Indicates if generating tones should be retained for one pattern cycle</param>
         Public Sub StopPattern(ByVal LeaveSignalsActive As Boolean)
-            ' A running pattern is only asked to stop. Its reservations are released when the
+            ' A running or pending pattern is only asked to stop. Its reservations are released when the
             ' Finished notification arrives.
-            If _IsPatternActive Then
-                _SignalApp.StopPattern(False)
+            If _IsPatternActive OrElse _State = SignalGeneratorState.Pending_Transmission Then
+                _SignalApp.StopPattern(LeaveSignalsActive)
             Else
                 ' Nothing has started and nothing is held, so there is nothing to undo.
                 If _Reserved.Count = 0 AndAlso _Reservations.Count = 0 Then Return
