@@ -77,7 +77,6 @@ Public MustInherit Class PhysicalMeasure
     End Operator
 
     Public Shared Operator <>(ByVal X1 As PhysicalMeasure, ByVal X2 As PhysicalMeasure) As Boolean
-        If X1 Is Nothing OrElse X2 Is Nothing Then Return False
         Return Not X1 = X2
     End Operator
 
