@@ -64,7 +64,7 @@ Friend Class RecordingRotaryBuffer
         Get
             ' Example: Length 100, MostRecent 20, ValidLength 30 gives 20 - 30 + 100 = 90.
             Dim lr As Integer = MostRecent - ValidLength
-            If lr < 0 Then lr += Length
+            If lr < Bottom Then lr += Length
             Return lr
         End Get
     End Property
