@@ -16,7 +16,7 @@ Namespace cyneLin
 
         Public ReadOnly Property IsValid() As Boolean
             Get
-                Return (_Number >= 0)
+                Return (_Number > 0)
             End Get
         End Property
 
@@ -86,7 +86,7 @@ Namespace cyneLin
                 If Not Serial.StartsWith("SN") Then Return False
                 If Serial.Length <> 8 Then Return False
                 For i As Integer = 2 To 7
-                    If Not Char.IsNumber(Serial.Chars(i)) Then Return False
+                    If Serial.Chars(i) < "0"c OrElse Serial.Chars(i) > "9"c Then Return False
                 Next
                 Return True
             End If
