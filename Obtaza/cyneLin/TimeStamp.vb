@@ -25,10 +25,9 @@ Public Class TimeStamp
 
     ReadOnly Property HostTime() As DateTime
         Get
-            ' TimeSpan.FromMilliseconds resolves only to the nearest millisecond, so HostTime and
-            ' everything built on it drop finer device time. 0.0004 s and 0 s give the same
-            ' HostTime.
-            Return _Epoch.Add(TimeSpan.FromMilliseconds(_DeviceTime * 1000))
+            ' Device time is converted to ticks, so HostTime and everything built on it keep
+            ' device time to the nearest 100 ns. 0.0004 s and 0 s give different HostTimes.
+            Return _Epoch.Add(TimeSpan.FromTicks(CLng(_DeviceTime * TimeSpan.TicksPerSecond)))
         End Get
     End Property
 
