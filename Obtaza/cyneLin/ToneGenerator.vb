@@ -552,7 +552,7 @@ Namespace cyneLin
                 .HopSet(ResourceName & ".Enable", True) = 0
                 .HopSet(ResourceName & ".Freq", True) = 1000
                 .HopSet(ResourceName & ".Level", True) = 0
-                .HopSet(ResourceName & ".Waveshape", True) = 0
+                .HopSet(ResourceName & ".WaveShape", True) = 0
                 If (SpecialPurpose And SpecialFunction.AM_Carrier) <> 0 OrElse (SpecialPurpose And SpecialFunction.FSK_Generator) <> 0 Then
                     .HopSet(ResourceName & ".Modulation", True) = ModulationSetting.Normal_Tone
                 End If
