@@ -84,7 +84,7 @@ Namespace cyneLin
         ''' </summary>
         Private Shared Function CleanString(ByVal InString As String) As String
             Dim I As Integer = InString.IndexOf(vbNullChar)
-            If I > 0 Then Return InString.Substring(0, I)
+            If I >= 0 Then Return InString.Substring(0, I)
             Return InString
         End Function
 
