@@ -17,6 +17,7 @@ Namespace cyneLin
                 ' HexNumber reads the 16 digits as two's complement, so digit strings with the top
                 ' bit set give negative values.
                 Me._Value = Long.Parse(UnitID, System.Globalization.NumberStyles.HexNumber)
+                If (Me._Value = -1) Then Me._Value = 0
             End If
         End Sub
 
