@@ -160,7 +160,8 @@ Namespace cyneLin
     End Operator
 
     Public Overloads Shared Operator >(ByVal x1 As UnitQuantity, ByVal x2 As UnitQuantity) As Boolean
-      Return x1.Value > x2.Value
+      CheckUnits(x1, x2)
+      Return x1.ToAbsolute.Value > x2.ToAbsolute.Value
     End Operator
 
     Private Shared Sub CheckUnits(ByVal X1 As UnitQuantity, ByVal X2 As UnitQuantity)
