@@ -10,8 +10,8 @@ Public Class SampleFormatInfo
     Private _Source As SampleSource
 
     ''' <summary>
-    ''' Maximum comes before minimum. WaveSampleWriter divides by their difference, so equal values
-    ''' give an infinite scale factor.
+    ''' Maximum comes before minimum. WaveSampleWriter divides by the larger of their sizes, so two
+    ''' zeros give an infinite scale factor.
     ''' </summary>
     Friend Sub New(ByVal Source As SampleSource, ByVal UnderlyingResolution As Integer, ByVal MaxPossibleValue As Double, ByVal MinPossibleValue As Double)
         _Source = Source

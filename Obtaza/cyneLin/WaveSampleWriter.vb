@@ -54,9 +54,9 @@ Public Class WaveSampleWriter
                     For i = 0 To .ChannelCount - 1
                         Dim chk As SampleChunk = .Channel(i)
                         With chk.SampleFormat
-                            ' Maps the source's full range onto 65536 steps. Example: a range of
-                            ' +10 to -10 gives 65536 / 20 = 3276.8 per unit.
-                            _ScaleFactors(i) = (2 ^ 16) / (.MaximumPossibleValue - .MinimumPossibleValue)
+                            ' Maps the larger of the two range limits onto 32767 steps. Example: a
+                            ' range of +10 to -10 gives 32767 / 10 = 3276.7 per unit.
+                            _ScaleFactors(i) = 32767.0 / Math.Max(Math.Abs(CDbl(.MaximumPossibleValue)), Math.Abs(CDbl(.MinimumPossibleValue)))
                             ' The stored factor is the inverse, converting written values back to
                             ' source units.
                             _ChannelAssignments.Add(chk.SampleFormat.Source, New WaveChannelInfo(chk.SampleFormat, Frame.SampleRate, i, 1 / _ScaleFactors(i)))

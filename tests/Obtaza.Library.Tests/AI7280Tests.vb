@@ -197,8 +197,8 @@ Public Class AI7280Tests
                         Assert.False(.IsDownloading)
                         Dim Samples = WaveChannel(P, 0)
                         Assert.Equal(.RecordedSamples, Samples.Length)
-                        ' 1 Vrms over the +/-10 V range of 65536 steps.
-                        Dim Rms = Math.Sqrt(Samples.Average(Function(x) x * x)) / 3276.8
+                        ' 1 Vrms with 10 V, the larger range limit, at 32767 steps.
+                        Dim Rms = Math.Sqrt(Samples.Average(Function(x) x * x)) / 3276.7
                         Assert.Equal(1.0, Rms, 1)
                     End With
                     Assert.Equal(19531, BitConverter.ToInt32(IO.File.ReadAllBytes(P), 24))
@@ -225,9 +225,9 @@ Public Class AI7280Tests
                         Dim Done As SampleWriter = Nothing
                         .StartDownload(New WaveSampleWriter(P), Sub(w) Done = w)
                         Assert.True(Within(5, Function() Done IsNot Nothing))
-                        ' Voltage and current over +/-204.7 in 65536 steps.
-                        Dim Volts = WaveChannel(P, 0).Select(Function(x) x * 409.4 / 65536).ToArray()
-                        Dim MilliAmps = WaveChannel(P, 1).Select(Function(x) x * 409.4 / 65536).ToArray()
+                        ' Voltage and current with 204.7, the larger range limit, at 32767 steps.
+                        Dim Volts = WaveChannel(P, 0).Select(Function(x) x * 204.7 / 32767).ToArray()
+                        Dim MilliAmps = WaveChannel(P, 1).Select(Function(x) x * 204.7 / 32767).ToArray()
                         Assert.Equal(.RecordedSamples, Volts.Length)
                         Assert.Equal(48.0, Volts(50), 0)
                         Assert.Equal(0.0, MilliAmps(50), 0)
