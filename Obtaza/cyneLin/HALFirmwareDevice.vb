@@ -712,9 +712,8 @@ Namespace cyneLin
 
             ' Waits up to about 10 s for the reset command to leave the port before the medium
             ' is closed.
-            Dim WD As New Stopwatch()
-            WD.Start()
-            Do While IsDataPendingToTransmit AndAlso WD.ElapsedMilliseconds < 10000
+            Dim Waited As Stopwatch = Stopwatch.StartNew
+            Do While IsDataPendingToTransmit AndAlso Waited.ElapsedMilliseconds < 10000
                 Thread.Sleep(10)
             Loop
 
