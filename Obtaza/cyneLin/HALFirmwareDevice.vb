@@ -964,7 +964,7 @@ Namespace cyneLin
                 Dim Found As Boolean = False
 
                 For Each D As ComPortDescriptor In ComPort.AvailableMediums
-                    Dim d2 As New HalDevice
+                    Dim PortDevice As New HalDevice
                     Dim s As ComPort
 
                     Try
@@ -975,10 +975,10 @@ Namespace cyneLin
                         s.Break = True
                         Thread.Sleep(250)
                         s.Break = False
-                        d2.Open(s, Nothing)
+                        PortDevice.Open(s, Nothing)
                     Catch ex As Exception
                         'Fine next
-                        If d2 IsNot Nothing AndAlso d2.IsConnected Then d2.Close()
+                        If PortDevice IsNot Nothing AndAlso PortDevice.IsConnected Then PortDevice.Close()
                         Continue For
                     End Try
 
@@ -986,23 +986,23 @@ Namespace cyneLin
                     Try
                         ' The first reply is discarded. Only the second, with quotes and carriage
                         ' returns removed, is compared with this unit's UnitID.
-                        Dim inf As String = d2.Send("?HS1", "", False, "Locate device on COM port", False, Nothing, False)
-                        inf = d2.Send("?HS1", "", False, "", False, Nothing, True).Replace("""", "").Replace(vbCr, "")
+                        Dim inf As String = PortDevice.Send("?HS1", "", False, "Locate device on COM port", False, Nothing, False)
+                        inf = PortDevice.Send("?HS1", "", False, "", False, Nothing, True).Replace("""", "").Replace(vbCr, "")
 
                         Dim u As UnitID = New UnitID(inf)
                         If u.IsValid And u = Me.UnitID Then
                             ' The matching port is detached as a raw medium to serve as the
                             ' bootloader channel. Ports that do not match are closed before the
                             ' next port is tried.
-                            HostBackChannel = d2.CloseAndExtractMedium
+                            HostBackChannel = PortDevice.CloseAndExtractMedium
                             Exit For
                         End If
                     Catch ex As Exception
-                        d2.Close()
+                        PortDevice.Close()
                     End Try
 
-                    If d2 IsNot Nothing AndAlso d2.IsConnected Then d2.Close()
-                    d2 = Nothing
+                    If PortDevice IsNot Nothing AndAlso PortDevice.IsConnected Then PortDevice.Close()
+                    PortDevice = Nothing
                 Next
 
 
@@ -1037,8 +1037,8 @@ Namespace cyneLin
             ' when it is a serial port.
             If HostBackChannel Is Nothing Then
                 HostBackChannel = CloseAndExtractMedium()
-                Dim C2 As ComPort = TryCast(HostBackChannel, ComPort)
-                If C2 IsNot Nothing Then C2.ChangeBaudRate(9600)
+                Dim BackChannelPort As ComPort = TryCast(HostBackChannel, ComPort)
+                If BackChannelPort IsNot Nothing Then BackChannelPort.ChangeBaudRate(9600)
             End If
 
             Dim B As HALBootloader = HALBootloader.Intercept(HostBackChannel, 10000, 150)
