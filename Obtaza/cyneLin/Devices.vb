@@ -687,8 +687,8 @@ Namespace cyneLin
       End Get
     End Property
     ''' <summary>
-    ''' If reserving either tone generator fails, every generator ticket taken so far is revoked
-    ''' before the exception is rethrown.
+    ''' If reserving either tone generator fails, every generator ticket taken so far and the AM
+    ''' modulator's own ticket are revoked before the exception is rethrown.
     ''' </summary>
     Friend Function Reserve(ByVal OnBehalfOf As Object) As IReservationTicket
       Dim Result As IReservationTicket = Nothing
