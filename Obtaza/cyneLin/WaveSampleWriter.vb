@@ -56,7 +56,7 @@ Public Class WaveSampleWriter
                         With chk.SampleFormat
                             ' Maps the larger of the two range limits onto 32767 steps. Example: a
                             ' range of +10 to -10 gives 32767 / 10 = 3276.7 per unit.
-                            _ScaleFactors(i) = 32767.0 / Math.Max(Math.Abs(CDbl(.MaximumPossibleValue)), Math.Abs(CDbl(.MinimumPossibleValue)))
+                            _ScaleFactors(i) = 32767.0 / Math.Max(Math.Abs(.MaximumPossibleValue), Math.Abs(.MinimumPossibleValue))
                             ' The stored factor is the inverse, converting written values back to
                             ' source units.
                             _ChannelAssignments.Add(chk.SampleFormat.Source, New WaveChannelInfo(chk.SampleFormat, Frame.SampleRate, i, 1 / _ScaleFactors(i)))
