@@ -32,8 +32,8 @@ Namespace cyneLin
             ' Invalid serials print as an empty string, including when joined with the & operators
             ' below.
             If Not IsValid Then Return ""
-            ' There is no zero padding, so 1234 gives "SN1234".
-            Return "SN" & _Number
+            ' The number is padded to six digits, so 1234 gives "SN001234", which parses back.
+            Return "SN" & _Number.ToString("000000")
         End Function
 
         Private Sub New(ByVal Number As Integer)

@@ -66,6 +66,7 @@ Public Class ValueTypeTests
         Assert.Null(aiModel.GetModel(SerialNumber.Parse("SN12")))
         Assert.Null(aiModel.GetModel(SerialNumber.Create(990001)))
         Assert.False(SerialNumber.Create(999999).NextSerialNumber.IsValid)
+        Assert.True(SerialNumber.Parse(SerialNumber.Create(12345).ToString) = SerialNumber.Create(12345))
     End Sub
 
     <Fact>
