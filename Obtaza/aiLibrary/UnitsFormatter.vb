@@ -90,7 +90,7 @@ Public Class UnitsFormatter
         If Number = 0 Then Return "0"
 
         ' The number of digits to the left of the decimal
-        Dim IntegerPart As Integer = CInt(Abs(Number))
+        Dim IntegerPart As Double = Round(Abs(Number))
         Dim IntegerPartText As String = IntegerPart.ToString("0", Culture)
         ' N counts the integer-part digits, for example 123.4 gives N = 3 and 0.5 gives N = 1.
         Dim N As Integer = IntegerPartText.Length
@@ -232,14 +232,14 @@ Public Class UnitsFormatter
         If Value = 0 Then
             ' Zero skips scaling, because its exponent would be -Infinity, and is printed without
             ' a prefix.
-            Return FormatSigFigs(Value, SigFigs, MaxDigits, TrimTrailingZeros) & " " & Units
+            Return FormatSigFigs(Value, Culture, SigFigs, MaxDigits, TrimTrailingZeros) & " " & Units
         End If
 
         ' Starting at None means values that match no scaling branch print with no prefix.
         Dim Prefix As SI_Prefix = SI_Prefix.None
         Dim ScaledValue As Double = ScaleToMetric(Value, Prefix)
         ' For example, 1240 with "W" scales to 1.24 with Kilo and gives "1.24 kW".
-        Return FormatSigFigs(ScaledValue, SigFigs, MaxDigits, TrimTrailingZeros) & " " & GetMetricPrefix(Prefix) & Units
+        Return FormatSigFigs(ScaledValue, Culture, SigFigs, MaxDigits, TrimTrailingZeros) & " " & GetMetricPrefix(Prefix) & Units
     End Function
 
     ''' <summary>
@@ -281,8 +281,9 @@ Public Class UnitsFormatter
         ' "100:00:00:00".
         Dim Result As String = "", Terms(2) As Integer
         Dim IsNegative As Boolean = TimeInSeconds < 0
-        ' Terms are built from the magnitude, and the sign is added back only at the end.
-        Dim Time As Double = Abs(TimeInSeconds)
+        ' Terms are built from the magnitude, and the sign is added back only at the end. It is
+        ' rounded to the digits shown first, so 119.7 with no sub-second digits gives "2:00".
+        Dim Time As Double = Round(Abs(TimeInSeconds), NumSubSecondDigits, MidpointRounding.AwayFromZero)
 
         'Get largest terms first
         Terms(0) = CInt(Floor(Time / OneDay))

@@ -54,6 +54,9 @@ Public Class ValueTypeTests
         Assert.Equal("0.12", aiLibrary.UnitsFormatter.FormatSigFigs(0.1234, 2))
         Assert.Equal("1.10", aiLibrary.UnitsFormatter.FormatSigFigs(1.1, 3, 2, False))
         Assert.Equal("1:30.23", aiLibrary.UnitsFormatter.SecondsToTimeString(90.234, False, 2))
+        Assert.Equal("2:00", aiLibrary.UnitsFormatter.SecondsToTimeString(119.7))
+        Assert.Equal("3000000000", aiLibrary.UnitsFormatter.FormatSigFigs(3000000000.0))
+        Assert.Equal("1,24 kW", aiLibrary.UnitsFormatter.FormatEngineering(1240, "W", Globalization.CultureInfo.GetCultureInfo("de-DE")))
     End Sub
 
     <Fact>
