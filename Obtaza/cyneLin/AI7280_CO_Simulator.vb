@@ -1950,7 +1950,7 @@ Unsupported:
                             If hpf.Order = 4 Then
                                 With _App
                                     .HopSet("Filter.Type", True) = 2
-                                    .HopSet("Filter.LoFreq", True) = hpf.CornerFrequency.Value
+                                    .HopSet("Filter.HiFreq", True) = hpf.CornerFrequency.Value
                                     .Release()
                                 End With
                                 Return
@@ -2842,7 +2842,8 @@ Unsupported:
             Private _ReservationTicket As IReservationTicket = Nothing
             Friend Overloads Sub StartDownload(ByVal Stream As SampleWriter, ByVal Source As SupportScriptManager.DownloadSources, ByVal Blocksize As Integer, ByVal Interval As Double, ByVal CallWhenComplete As DownloadCompleteDelegate)
                 ' The resource is reserved before anything else. The ticket is revoked in
-                ' ReceivedDownloadSamples when a packet flagged as last arrives.
+                ' ReceivedDownloadSamples when a packet flagged as last arrives, or here when the
+                ' download cannot be initiated.
                 _ReservationTicket = _App.Support.DownloadResource.Reserve(Me)
                 Try
                     ' The download begins at the least recent sample and covers every valid
@@ -2854,6 +2855,8 @@ Unsupported:
                 Catch ex As Exception
                     _State = RecordingState.Stopped
                     _DownloadCount = 0
+                    _ReservationTicket.Revoke()
+                    _ReservationTicket = Nothing
                     Throw ex
                 Finally
                     MyBase.StartDownload(Stream, CallWhenComplete)

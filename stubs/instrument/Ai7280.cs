@@ -32,7 +32,6 @@ class Ai7280 : Device
     Download download;
 
     bool HookDetect => Program.Line.Current > 0 && Program.Line.Current >= V("TelInt.HookThreshold");
-    protected override string HighPassCorner => "Filter.LoFreq";
 
     int MeterPulsesLeft(double abs)
     {

@@ -287,7 +287,6 @@ abstract class Device
     }
 
     static double Rms(List<Tone> s) => Math.Sqrt(s.Sum(t => t.L * t.L));
-    protected virtual string HighPassCorner => "Filter.HiFreq";
 
     bool MainPass(double f)
     {   // ideal filters; weighting filters pass everything
@@ -296,7 +295,7 @@ abstract class Device
         return (int)V("Filter.Type") switch
         {
             1 => f <= lo,
-            2 => f >= V(HighPassCorner),
+            2 => f >= hi,
             3 => f >= hi && f <= lo,
             4 => Math.Abs(f - lo) <= lo * 0.1,
             5 => Math.Abs(f - lo) > lo * 0.05,

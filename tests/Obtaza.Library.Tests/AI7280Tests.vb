@@ -156,7 +156,10 @@ Public Class AI7280Tests
                     Assert.Equal(0.3, Notched.ToVrms.Value, 2)
                     Assert.Equal(3.9, Voltage.Value, 1)
                     Assert.Equal(26.0, Current.ValueInMilliAmps, 1)
+                    CO.Meter.MeasurementFilter = Filter.ButterworthHighPass(Frequency.InHz(2000))
+                    Assert.Equal(2000.0, DirectCast(CO.Meter.MeasurementFilter, HighPassFilter).CornerFrequency.Value)
                 Finally
+                    CO.Meter.MeasurementFilter = Nothing
                     TE.ToneA.StopGenerator()
                     TE.TelInt.GoOnHook()
                 End Try
