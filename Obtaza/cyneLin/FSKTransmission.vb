@@ -77,7 +77,7 @@ Namespace cyneLin
         ''' <summary>Returns the twist of the Frequency levels</summary>
         Public ReadOnly Property Twist() As UnitlessQuantity
             Get
-                Return Me.MarkLevel / Me.SpaceLevel
+                Return Me.SpaceLevel / Me.MarkLevel
             End Get
         End Property
 

@@ -20,6 +20,8 @@ Public Class QuantityTests
         Assert.Equal(1.5, Space.ToVrms.Value, 6)
         Dim Settings = FSKPhysicalSettings.GetDefaults(CallerIDStandardBody.TIA_Telecordia, SignalLevel.InVrms(1))
         Assert.Equal(1.0, Settings.Twist.ToAbsolute.Value, 6)
+        Settings = FSKPhysicalSettings.GetDefaults(CallerIDStandardBody.TIA_Telecordia, SignalLevel.InVrms(1), UnitlessQuantity.IndB(20 * Math.Log10(3)))
+        Assert.Equal(3.0, Settings.Twist.ToAbsolute.Value, 6)
     End Sub
 
 End Class
