@@ -1442,11 +1442,11 @@ Namespace cyneLin
             ' All-zero samples would make the scale below divide by zero.
             If Peak <= 0 Then Throw New ArgumentException("Cannot create a custom waveshape with all zero samples")
             Dim CF As Double = -1
-            ' The crest factor is taken as 1 over the standard deviation of the raw samples. For
-            ' 0, 2, 0, -2 the sum is 0 and the sum of squares is 8, so the variance is 8/4 = 2,
-            ' the deviation about 1.414 and the crest factor about 0.707. A constant non-zero
-            ' input has zero deviation and keeps -1.
-            If StdDev > 0 Then CF = 1 / StdDev
+            ' The crest factor is the peak over the standard deviation of the samples, which does
+            ' not depend on their scale. For 0, 2, 0, -2 the sum is 0 and the sum of squares is 8,
+            ' so the variance is 8/4 = 2, the deviation about 1.414 and the crest factor 2 / 1.414,
+            ' about 1.414. A constant non-zero input has zero deviation and keeps -1.
+            If StdDev > 0 Then CF = Peak / StdDev
             ' Scaling by 1/peak makes the largest magnitude exactly 1, so 0, 2, 0, -2 becomes 0,
             ' 1, 0, -1.
             Dim scale As Double = 1.0 / Peak

@@ -36,6 +36,7 @@ Public Class SignalTests
         Assert.Equal(1.0, Math.Sqrt(Twisted.LowTone.Level.Value ^ 2 + Twisted.HighTone.Level.Value ^ 2), 6)
         Dim Three = New MultiToneSignal(SignalLevel.InVrms(1), Frequency.InHz(950), Frequency.InHz(1400), Frequency.InHz(1800))
         Assert.Equal(1 / Math.Sqrt(3), Three.Tones(2).Level.Value, 6)
+        Assert.Equal(Math.Sqrt(2), CustomWaveShape.Create("Steps", {0, 2, 0, -2}).CrestFactor, 6)
     End Sub
 
     <Fact>
