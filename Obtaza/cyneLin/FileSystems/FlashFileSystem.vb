@@ -492,6 +492,8 @@ Friend Class FlashFileSystem
                     ' in the same update avoid the space just given to earlier ones.
                     For Index = 0 To .Count - 1
                         Dim FFile As FlashFile = .FileByIndex(Index)
+                        ' The directory area holds at most _MaxFiles entries.
+                        If DirCopy.Count >= _MaxFiles Then Throw New FileSystemFullException
                         Dim NewOffset As Int32 = _FindBestLocationForFile(DirCopy, FFile)
                         DirCopy.Add(New DirectoryEntry(FFile.FileID, NewOffset, FFile.Size))
                     Next
@@ -690,10 +692,11 @@ Friend Class FlashFileSystem
 
             'Round the transfer length up to a multiple of the transfer size
             ReadLength = Count
-            ' A miss reads the request rounded up to a multiple of 128 bytes. A 12-byte item
-            ' header read fetches 128 bytes, so the next header or a small item usually comes from
-            ' memory.
+            ' A miss reads the request rounded up to a multiple of 128 bytes, but not past the end
+            ' of flash. A 12-byte item header read fetches 128 bytes, so the next header or a small
+            ' item usually comes from memory.
             If ReadLength Mod _MaxTransferSize <> 0 Then ReadLength = (ReadLength \ _MaxTransferSize + 1) * _MaxTransferSize
+            If FlashAddress + ReadLength > _FlashSizeBytes Then ReadLength = _FlashSizeBytes - FlashAddress
             _CacheData = _GetData(FlashAddress, ReadLength, HighLevelOperation, ForceReload)
             ' The window always starts at the requested address, so the copy below starts at index
             ' 0.
