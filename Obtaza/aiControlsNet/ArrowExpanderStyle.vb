@@ -126,7 +126,7 @@ Namespace aiControlsNet
             End If
 
             With Colours
-                PaintExpander(g, Location, Attributes.Size, Attributes.Filled, .Colour("ExpanderBorder", State, Color.Black), .Colour("Expander", State, Color.Gray), Expanded)
+                Return PaintExpander(g, Location, Attributes.Size, Attributes.Filled, .Colour("ExpanderBorder", State, Color.Black), .Colour("Expander", State, Color.Gray), Expanded)
             End With
 
         End Function
